@@ -169,4 +169,6 @@ public class converterClass : Iconverter, converter, _IconverterEvents_Event
   public virtual extern void ripper_ToWav(
     int TrackNum,
     [MarshalAs(UnmanagedType.BStr), In] string outPath);
+
+  public virtual extern event _IconverterEvents_doneEventHandler done;
 }

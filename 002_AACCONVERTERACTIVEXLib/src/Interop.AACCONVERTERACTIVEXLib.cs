@@ -58,6 +58,8 @@ namespace AACCONVERTERACTIVEXLib
 		/// </summary>
 		[DispId(-552), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
 		public virtual extern void AboutBox();
+
+		public virtual extern event _DAacconverteractiveXEvents_ConversionEventHandler Conversion;
 	}
 
 	/// <summary>

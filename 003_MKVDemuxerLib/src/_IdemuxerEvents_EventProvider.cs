@@ -39,6 +39,20 @@ namespace MKVDemuxerLib
             GC.SuppressFinalize(this);
         }
 
+        /// <summary>
+        /// Disconnects the sinks that are still advised and releases the connection point.
+        /// </summary>
+        public void Finalize()
+        {
+            if (m_ConnectionPoint == null)
+                return;
+            foreach (_IdemuxerEvents_SinkHelper sinkHelper in m_aEventSinkHelpers)
+                m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+            Marshal.ReleaseComObject(m_ConnectionPoint);
+            m_ConnectionPoint = null;
+            m_aEventSinkHelpers = null;
+        }
+
         private IConnectionPointContainer m_ConnectionPointContainer;
         private ArrayList m_aEventSinkHelpers;
         private IConnectionPoint m_ConnectionPoint;

@@ -51,7 +51,7 @@ Public Class MKVDemuxer
     ''' track at all sets HASAudio.
     ''' </summary>
     Public Overloads Function isMKVFormat(ByVal input As String) As Boolean
-        myMKV = New demuxerClass
+        myMKV = CreateObject("MKVDemuxerLib.demuxer")
         Dim retVal As Integer
         myMKV.isMKV(input, retVal)
 
@@ -77,7 +77,7 @@ Public Class MKVDemuxer
 
         ' With more than one track, the user picks one in a modal dialog. A track without a title
         ' is listed by codec, rate and channels, for example "A_AAC (48000, 2 Channels)".
-        ' _SelectTRACK is read after the dialog closes.
+        ' AppConfig.SelectedTrack is read after the dialog closes.
         If nTracks > 1 Then
 
             For i As Integer = 0 To nTracks - 1
@@ -90,17 +90,17 @@ Public Class MKVDemuxer
                 myMKV.setSelectedTrack(i)
                 myMKV.getInfoTrack(nChannels, nSampleRate, trackLen, strAudioCodecID, title)
                 If title = "" Then
-                    selectTracks.ComboBox1.Items.Add(strAudioCodecID & " (" & nSampleRate.ToString & ", " & nChannels.ToString & " Channels)")
+                    My.Forms.TrackSelectForm.TrackComboBox.Items.Add(strAudioCodecID & " (" & nSampleRate.ToString & ", " & nChannels.ToString & " Channels)")
                 Else
-                    selectTracks.ComboBox1.Items.Add(title)
+                    My.Forms.TrackSelectForm.TrackComboBox.Items.Add(title)
                 End If
             Next
 
 
-            selectTracks.ComboBox1.SelectedIndex = 0
-            selectTracks.ShowDialog()
+            My.Forms.TrackSelectForm.TrackComboBox.SelectedIndex = 0
+            My.Forms.TrackSelectForm.ShowDialog()
 
-            myMKV.setSelectedTrack(_SelectTRACK)
+            myMKV.setSelectedTrack(AppConfig.SelectedTrack)
         Else
             myMKV.setSelectedTrack(0)
             Dim nChannels As Integer
@@ -109,10 +109,10 @@ Public Class MKVDemuxer
             Dim trackLen As Integer
             Dim title As String
             myMKV.getInfoTrack(nChannels, nSampleRate, trackLen, strAudioCodecID, title)
-            _SelectTRACK = 0
+            AppConfig.SelectedTrack = 0
         End If
 
-        myMKV.setSelectedTrack(_SelectTRACK)
+        myMKV.setSelectedTrack(AppConfig.SelectedTrack)
         Dim nChannels1 As Integer
         Dim nSampleRate1 As Integer
         Dim strAudioCodecID1 As String
@@ -179,8 +179,8 @@ Public Class MKVDemuxer
         For j As Integer = 0 To Audio - 1
             ' Cancelling leaves the loop but still closes both files and returns True, so the
             ' output holds only the samples written so far.
-            If generalCancel Then Exit For
-            RaiseEvent working(getPercent(j, Audio - 1))
+            If AppConfig.CancelRequested Then Exit For
+            RaiseEvent working(SkinModule.Percent(j, Audio - 1))
             myMKV.getSampleInfo(j, sampleNumber, startSample, len, iSize)
             ReDim cluster(CInt(len))
 

@@ -298,7 +298,7 @@ Public Class aviDemuxer
 
             If ((groupId = ToFourCC(RIFF4CC) Or groupId = ToFourCC(RIFX4CC)) And (formType = ckidAVI)) Then
                 ' While there is something in our "file"
-                While (fileLeft > 0 And Not generalCancel)
+                While (fileLeft > 0 And Not AppConfig.CancelRequested)
                     If Not readElement(fileLeft, disk, brain) Then
 
                         ' Close the input file
@@ -348,7 +348,7 @@ Public Class aviDemuxer
     ''' Only the listed list types are descended into; any other list is skipped as one block.
     ''' </summary>
     Private Sub ProcessAVIList(ByVal FourCC As Integer, ByRef size As Long, ByVal fis As FileStream, ByVal dis As BinaryReader)
-        If generalCancel Then Return
+        If AppConfig.CancelRequested Then Return
 
         If ckidAVIHeaderList = FourCC Or ckidAVIStreamList = FourCC Or ckidINFOList = FourCC Or &H69766F6D = FourCC Then
             While size > 0
@@ -374,7 +374,7 @@ Public Class aviDemuxer
         End If
 
         ' Nothing converts to False for a Boolean return, so a cancel also ends the caller's loop.
-        If generalCancel Then Return Nothing
+        If AppConfig.CancelRequested Then Return Nothing
 
         Dim Block() As Byte
         ReDim Block(4)
@@ -437,7 +437,7 @@ Public Class aviDemuxer
         End If
 
         ' Nothing becomes False here as well, so a cancel ends the top-level loop.
-        If generalCancel Then Return Nothing
+        If AppConfig.CancelRequested Then Return Nothing
 
         Dim Block() As Byte
         ReDim Block(4)

@@ -483,8 +483,8 @@ patlayan:
                         For i As Integer = 0 To listChunksAddress.GetUpperBound(0) - 2
                             ' Cancelling leaves the loop but still closes both files and returns
                             ' 0.
-                            If generalCancel Then Exit For
-                            RaiseEvent working(getPercent(i, listChunksAddress.GetUpperBound(0) - 2))
+                            If AppConfig.CancelRequested Then Exit For
+                            RaiseEvent working(SkinModule.Percent(i, listChunksAddress.GetUpperBound(0) - 2))
                             nowAddress = listChunksAddress(i)
                             sampleToCome = nowSize
                             ' stsc is run-length. A chunk keeps the previous count until an

@@ -63,8 +63,8 @@ Public Class tagfrm
             If My.Forms.mainfrm.myTags(I).isCustom = False Then
                 Dim mytempx As New MediaInfoReader
                 mytempx.Open(My.Forms.mainfrm.mergeList.Items(I - 1).ToolTipText)
-                My.Forms.mainfrm.myTags(I).myTrackTile = mytempx.GetValue(StreamKind.General, 0, "Title: ", InfoKind.Text, InfoKind.Name)
-                My.Forms.mainfrm.myTags(I).myTrackPosition = mytempx.GetValue(StreamKind.General, 0, "Track: ", InfoKind.Text, InfoKind.Name)
+                My.Forms.mainfrm.myTags(I).myTrackTile = mytempx.GetValue(StreamKind.General, 0, "Title", InfoKind.Text, InfoKind.Name)
+                My.Forms.mainfrm.myTags(I).myTrackPosition = mytempx.GetValue(StreamKind.General, 0, "Track/Position", InfoKind.Text, InfoKind.Name)
                 mytempx.Close()
             End If
             ' Once marked custom, a later OK to All will not read this file's title and track

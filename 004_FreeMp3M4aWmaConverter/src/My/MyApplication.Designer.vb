@@ -11,7 +11,7 @@ Namespace My
         End Sub
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.FreeMp3M4aWmaConverter.Form1
+            Me.MainForm = Global.FreeMp3M4aWmaConverter.mainfrm
         End Sub
 
     End Class
