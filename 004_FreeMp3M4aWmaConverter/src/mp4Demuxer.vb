@@ -482,8 +482,9 @@ patlayan:
                         nowSample = 0
                         For i As Integer = 0 To listChunksAddress.GetUpperBound(0) - 2
                             ' Cancelling leaves the loop but still closes both files and returns
-                            ' 0.
-                            If AppConfig.CancelRequested Then Exit For
+                            ' 0. So does the last sample: the table has empty slots past the
+                            ' last chunk.
+                            If AppConfig.CancelRequested Or nowSample >= sampleCount Then Exit For
                             RaiseEvent working(SkinModule.Percent(i, listChunksAddress.GetUpperBound(0) - 2))
                             nowAddress = listChunksAddress(i)
                             sampleToCome = nowSize
