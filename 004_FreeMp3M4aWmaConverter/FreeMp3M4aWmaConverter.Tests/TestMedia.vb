@@ -27,7 +27,7 @@ Module TestMedia
         Return _folder
     End Function
 
-    Function File(ByVal name As String) As String
+    Function Sample(ByVal name As String) As String
         Return Path.Combine(Folder(), name)
     End Function
 
