@@ -32,8 +32,9 @@ public class Converter : converter
   }
 
   /// <summary>
-  /// A bit rate, frequency or channel mode of 0 or empty text keeps the encoder's own choice; with
-  /// MP3VBR 1, MP3VBRQUALITY (0 best to 9) sets the quality.
+  /// A bit rate below 8 kbit/s, a frequency below 8000 Hz or a channel mode other than mono or
+  /// stereo keeps the encoder's own choice; with MP3VBR 1, MP3VBRQUALITY (0 best to 9) sets the
+  /// quality.
   /// </summary>
   public void setMp3Parameters(int MP3BITRATE, string MP3CHANNEL, int MP3CRC, int MP3COPYRIGHT, int MP3ORIGINAL, int MP3Private,
     int MP3VBR, string MP3Method, int MP3MAXBITRATE, string MP3QUALITY, string MP3VBRQUALITY, int MP3FREQUENCY, int MP3VBRHEADER)
@@ -41,9 +42,9 @@ public class Converter : converter
     mp3Arguments = "-c:a libmp3lame";
     if (MP3VBR == 1)
       mp3Arguments += " -q:a " + (int.TryParse(MP3VBRQUALITY, out var quality) && quality is >= 0 and <= 9 ? quality : 4);
-    else if (MP3BITRATE > 0)
+    else if (MP3BITRATE >= 8)
       mp3Arguments += $" -b:a {MP3BITRATE}k";
-    if (MP3FREQUENCY > 0)
+    if (MP3FREQUENCY >= 8000)
       mp3Arguments += $" -ar {MP3FREQUENCY}";
     var mode = (MP3CHANNEL ?? "").ToLowerInvariant();
     if (mode.Contains("mono"))
@@ -54,14 +55,15 @@ public class Converter : converter
       mp3Arguments += " -write_xing 0";
   }
 
+  /// <summary>The same rule: values the encoder can't take keep its own choice.</summary>
   public void setWmaParameters(int inBitrate, int inFrequency, int inChannel)
   {
     wmaArguments = "-c:a wmav2";
-    if (inBitrate > 0)
+    if (inBitrate >= 8)
       wmaArguments += $" -b:a {inBitrate}k";
-    if (inFrequency > 0)
+    if (inFrequency >= 8000)
       wmaArguments += $" -ar {inFrequency}";
-    if (inChannel > 0)
+    if (inChannel is 1 or 2)
       wmaArguments += $" -ac {inChannel}";
   }
 
