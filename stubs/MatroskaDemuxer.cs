@@ -56,7 +56,19 @@ public class MatroskaDemuxer : MKVDemuxerLib.demuxer
   {
     file = inFile;
     audioTracks.Clear();
-    using var stream = File.OpenRead(inFile);
+    WalkSegment((reader, _) =>
+    {
+      if (reader.ElementId.EncodedValue == InfoId)
+        ReadSegmentInfo(reader);
+      else if (reader.ElementId.EncodedValue == TracksId)
+        ReadTracks(reader);
+    });
+  }
+
+  /// <summary>Hands each child of the file's Segment to visit.</summary>
+  void WalkSegment(Action<EbmlReader, Stream> visit)
+  {
+    using var stream = File.OpenRead(file);
     var reader = new EbmlReader(stream);
     while (reader.ReadNext())
     {
@@ -64,12 +76,7 @@ public class MatroskaDemuxer : MKVDemuxerLib.demuxer
         continue;
       reader.EnterContainer();
       while (reader.ReadNext())
-      {
-        if (reader.ElementId.EncodedValue == InfoId)
-          ReadSegmentInfo(reader);
-        else if (reader.ElementId.EncodedValue == TracksId)
-          ReadTracks(reader);
-      }
+        visit(reader, stream);
       reader.LeaveContainer();
     }
   }
@@ -147,40 +154,31 @@ public class MatroskaDemuxer : MKVDemuxerLib.demuxer
   {
     frames.Clear();
     var track = audioTracks.Find(candidate => candidate.Number == Track);
-    using var stream = File.OpenRead(file);
-    var reader = new EbmlReader(stream);
-    while (reader.ReadNext())
+    WalkSegment((reader, stream) =>
     {
-      if (reader.ElementId.EncodedValue != SegmentId)
-        continue;
+      if (reader.ElementId.EncodedValue != ClusterId)
+        return;
+      long clusterTime = 0;
       reader.EnterContainer();
       while (reader.ReadNext())
       {
-        if (reader.ElementId.EncodedValue != ClusterId)
-          continue;
-        long clusterTime = 0;
-        reader.EnterContainer();
-        while (reader.ReadNext())
+        if (reader.ElementId.EncodedValue == TimecodeId)
+          clusterTime = (long)reader.ReadUInt();
+        else if (reader.ElementId.EncodedValue == SimpleBlockId)
+          ReadBlock(reader, stream, Track, clusterTime, track?.DefaultDuration ?? 0);
+        else if (reader.ElementId.EncodedValue == BlockGroupId)
         {
-          if (reader.ElementId.EncodedValue == TimecodeId)
-            clusterTime = (long)reader.ReadUInt();
-          else if (reader.ElementId.EncodedValue == SimpleBlockId)
-            ReadBlock(reader, stream, Track, clusterTime, track?.DefaultDuration ?? 0);
-          else if (reader.ElementId.EncodedValue == BlockGroupId)
+          reader.EnterContainer();
+          while (reader.ReadNext())
           {
-            reader.EnterContainer();
-            while (reader.ReadNext())
-            {
-              if (reader.ElementId.EncodedValue == BlockId)
-                ReadBlock(reader, stream, Track, clusterTime, track?.DefaultDuration ?? 0);
-            }
-            reader.LeaveContainer();
+            if (reader.ElementId.EncodedValue == BlockId)
+              ReadBlock(reader, stream, Track, clusterTime, track?.DefaultDuration ?? 0);
           }
+          reader.LeaveContainer();
         }
-        reader.LeaveContainer();
       }
       reader.LeaveContainer();
-    }
+    });
   }
 
   /// <summary>

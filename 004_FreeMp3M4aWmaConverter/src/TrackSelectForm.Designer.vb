@@ -26,9 +26,9 @@ Partial Class TrackSelectForm
         '
         'Label1
         '
+        Me.Label1.AutoSize = True
         Me.Label1.Location = New System.Drawing.Point(12, 12)
         Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(300, 13)
         Me.Label1.TabIndex = 0
         Me.Label1.Text = "This file holds several audio tracks. Choose one:"
         '
