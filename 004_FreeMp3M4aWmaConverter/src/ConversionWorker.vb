@@ -59,18 +59,25 @@ Public NotInheritable Class ConversionWorker
         AddHandler avi.working, AddressOf ReportProgress
         AddHandler mp4.working, AddressOf ReportProgress
         AddHandler mkv.working, AddressOf ReportProgress
+        Dim extracted As Boolean = True
         If avi.isfileAVI(file) Then
-            If Not avi.convert(file, raw) Then Exit Sub
+            extracted = avi.convert(file, raw)
             source = raw
         ElseIf mp4.isfileMP4(file) Then
-            If mp4.convert(file, raw) = -1 Then Exit Sub
+            extracted = mp4.convert(file, raw) <> -1
             source = raw
         ElseIf mkv.isMKVFormat(file) Then
-            If Not mkv.scanRaw(file, raw) Then Exit Sub
+            extracted = mkv.scanRaw(file, raw)
             source = raw
         End If
-        If AppConfig.CancelRequested Then Exit Sub
+        If extracted AndAlso Not AppConfig.CancelRequested Then Encode(source, file, tags)
+        If source <> file Then System.IO.File.Delete(source)
+    End Sub
 
+    ''' <summary>
+    ''' Converts source with the row's tags to MP3 or WMA, named after file, in ResolveFolder(file).
+    ''' </summary>
+    Private Sub Encode(ByVal source As String, ByVal file As String, ByVal tags As tagInfoMemory)
         _converter.setTaginfo(tags.myAlbum, tags.myArtist, tags.myComment, tags.myTrackGenre, tags.myTrackTile, tags.myTrackPosition, tags.myTrackYear)
         Dim target As String = Path.Combine(SkinModule.ResolveFolder(file), Path.GetFileNameWithoutExtension(file))
         If AppConfig.SelectedFormat = 1 Then
@@ -82,7 +89,6 @@ Public NotInheritable Class ConversionWorker
             End With
             _converter.toMP3(source, target & ".mp3", 0)
         End If
-        If source <> file Then System.IO.File.Delete(source)
     End Sub
 
     Private Sub ReportProgress(ByVal percent As Integer)
