@@ -68,20 +68,27 @@ Public Class MainWindowTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The list is longer than the view and scrolled down: OK tags the chosen row and no other.
+    ''' </summary>
     <Fact>
     Public Sub OkWritesTheChosenRowsTagAndItsTitleColumn()
         WithWindow(
             Sub(window)
+                window.AddFiles(Enumerable.Repeat(TestMedia.Sample("d.wav"), 30).ToArray())
                 window.TitleCheckBox.Checked = True
-                window.mergeList.Items(1).Selected = True
+                window.mergeList.EnsureVisible(window.mergeList.Items.Count - 1)
+                Dim row As Integer = window.mergeList.TopItem.Index + 1
+                Assert.True(row > 1)
+                window.mergeList.Items(row).Selected = True
                 Assert.True(EditTag(window, Sub(editor)
                                                 Fill(editor, "New Title", "4")
                                                 editor.Button1.PerformClick()
                                             End Sub))
-                Dim tags As tagInfoMemory = window.myTags(2)
+                Dim tags As tagInfoMemory = window.myTags(row + 1)
                 Assert.Equal({"Band", "Best Of", "New Title", "Rock", "4", "1999", "Live"}, {tags.myArtist, tags.myAlbum, tags.myTrackTile, tags.myTrackGenre, tags.myTrackPosition, tags.myTrackYear, tags.myComment})
-                Assert.Equal("New Title", window.mergeList.Items(1).SubItems(2).Text)
-                Assert.Equal("", window.myTags(1).myAlbum)
+                Assert.Equal("New Title", window.mergeList.Items(row).SubItems(2).Text)
+                Assert.Equal(1, window.myTags.Skip(1).Count(Function(entry) entry.isTagged))
             End Sub)
     End Sub
 

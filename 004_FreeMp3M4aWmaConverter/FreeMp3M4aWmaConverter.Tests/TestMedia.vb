@@ -22,6 +22,10 @@ Module TestMedia
             Make("g.mkv", String.Format(Sine, 220, 3) & String.Format(Sine, 1000, 5) & "-map 0 -map 1 -ac 2 -ar 44100 -c:a aac -metadata:s:a:0 title=Low -metadata:s:a:1 title=High")
             Make("h.mkv", String.Format(Sine, 300, 2) & String.Format(Sine, 900, 4) & "-map 0 -map 1 -ac 2 -ar 44100 -c:a aac -metadata:s:a:0 title=Left -metadata:s:a:1 title=Right")
             Make("i.mkv", String.Format(Sine, 440, 2) & "-ac 2 -ar 44100 -c:a libmp3lame")
+            Make("j.mkv", String.Format(Sine, 440, 2) & "-ac 1 -ar 22050 -c:a aac")
+            Make("j.aac", "-i """ & Sample("j.mkv") & """ -c copy")
+            Make("k.mkv", String.Format(Sine, 440, 2) & "-ac 2 -ar 48000 -c:a ac3")
+            Make("k.ac3", "-i """ & Sample("k.mkv") & """ -c copy")
             Make("long.wav", String.Format(Sine, 440, 1800) & "-ac 1 -ar 8000")
         End If
         Return _folder

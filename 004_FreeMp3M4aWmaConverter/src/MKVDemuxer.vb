@@ -150,6 +150,9 @@ Public Class MKVDemuxer
         If Not cTemp = "AC3" And Not cTemp = "AAC" Then
             Return False
         End If
+        _aacProfile = 1
+        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(nSampleRate1)
+        _channelConfig = nChannels1
 
 
         Dim once As Long
@@ -192,7 +195,7 @@ Public Class MKVDemuxer
             If cTemp = "AAC" Then
                 writeAACHeader(cluster, myBinaryWriter)
             Else
-                myBinaryWriter.Write(cluster, 0, len - 1)
+                myBinaryWriter.Write(cluster, 0, len)
             End If
 
         Next
@@ -240,7 +243,7 @@ Public Class MKVDemuxer
         Dim read As Integer = chunk.Length
 
         ' 56 bits are packed in all, so the header ends up in the low seven bytes of the Long.
-        ' Every frame gets the same fields except the frame length.
+        ' Every frame gets the track's profile, rate and channels; only the frame length varies.
         header = 0
         'adts_fixed_header info
         header = Write(header, 12, &HFFF)
@@ -248,12 +251,10 @@ Public Class MKVDemuxer
         header = Write(header, 2, 0)
         ' protection_absent is 1, so no CRC follows and the header stays at 7 bytes.
         header = Write(header, 1, 1)
-        ' Profile 1 (AAC LC), sampling frequency index 4 (44100 Hz), and below it channel
-        ' configuration 2.
-        header = Write(header, 2, 1)
-        header = Write(header, 4, 4)
+        header = Write(header, 2, _aacProfile)
+        header = Write(header, 4, _sampleRateIndex)
         header = Write(header, 1, 0)
-        header = Write(header, 3, 2)
+        header = Write(header, 3, _channelConfig)
         'adts_variable_header info
         header = Write(header, 1, 0)
         header = Write(header, 1, 0)

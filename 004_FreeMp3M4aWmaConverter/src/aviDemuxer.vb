@@ -561,7 +561,7 @@ Public Class aviDemuxer
     ''' Indices follow the ADTS sampling frequency table. Rates not listed return 0, the same index
     ''' as 96000.
     ''' </summary>
-    Public Function getIndexFromSampleRate(ByVal rate As Integer) As Integer
+    Public Shared Function getIndexFromSampleRate(ByVal rate As Integer) As Integer
 
         Select Case (rate)
             Case 96000

@@ -51,6 +51,8 @@ Public Class mp4Demuxer
     Friend Shared audioTrakSize As Integer = 0
     Friend Shared sampleCount As Integer = 0
     Friend Shared samplesPerChunk As Integer = 0
+    Private Shared _sampleRateIndex As Integer
+    Private Shared _channelConfig As Integer
     Public Event working(ByVal done As Integer)
 
     ''' <summary>
@@ -163,9 +165,8 @@ patlayan:
 
 
     ''' <summary>
-    ''' Scans moov's direct children for the first trak whose body has a fixed four-byte pattern at
-    ''' offsets 148 to 151, and records that trak's start and size. A trak body shorter than 152
-    ''' bytes makes the index throw, and the catch returns False.
+    ''' Scans moov's direct children for the first trak whose hdlr box names the handler type soun,
+    ''' and records that trak's start and size, and the rate index and channels of its mp4a entry.
     ''' </summary>
     Public Shared Function getAudioTrakInfo(ByVal input As String) As Boolean
         Dim inData As FileStream = Nothing
@@ -211,7 +212,14 @@ patlayan:
                     buffer = sdata.ReadBytes(atomSize - ATOM_PREAMBLE_SIZE)
 
 
-                    If (buffer(148) = &H73) And (buffer(149) = &H6F) And (buffer(150) = &H75) And (buffer(151) = &H6E) Then
+                    ' The handler type follows hdlr's version/flags and pre_defined words.
+                    Dim text As String = Encoding.ASCII.GetString(buffer)
+                    Dim hdlr As Integer = text.IndexOf("hdlr")
+                    If hdlr >= 0 AndAlso Mid(text, hdlr + 13, 4) = "soun" Then
+                        ' mp4a holds the channel count at 20 and the rate's integer part at 28.
+                        Dim mp4a As Integer = text.IndexOf("mp4a")
+                        _channelConfig = bytesToInt({buffer(mp4a + 20), buffer(mp4a + 21)})
+                        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(bytesToInt({buffer(mp4a + 28), buffer(mp4a + 29)}))
                         ' nowReading has not yet been advanced past this atom, so this is the
                         ' offset of the trak's own header. Example: moov at 32 with trak as its
                         ' first child gives 40.
@@ -578,7 +586,7 @@ patlayan:
     End Function
 
     ''' <summary>
-    ''' Same fixed ADTS header as in MKVDemuxer: AAC LC, index 4 (44100 Hz), two channels, no CRC.
+    ''' ADTS header as in MKVDemuxer: AAC LC with the trak's rate index and channels, no CRC.
     ''' Only the frame length, 7 + payload, varies.
     ''' </summary>
     Private Sub writeAACHeader(ByVal chunk() As Byte, ByVal inDos As BinaryWriter)
@@ -595,9 +603,9 @@ patlayan:
         header = Write(header, 2, 0)
         header = Write(header, 1, 1)
         header = Write(header, 2, 1)
-        header = Write(header, 4, 4)
+        header = Write(header, 4, _sampleRateIndex)
         header = Write(header, 1, 0)
-        header = Write(header, 3, 2)
+        header = Write(header, 3, _channelConfig)
         'adts_variable_header info
         header = Write(header, 1, 0)
         header = Write(header, 1, 0)

@@ -21,18 +21,17 @@ Public Class tagfrm
         Me.Text = ResourceText.TAGfrm_Text
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        ' The entry written is myTags(indexTag + 1 + TopItem.Index). For example, indexTag 2 with
-        ' top item 5 writes myTags(8).
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).isCustom = True
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myAlbum = Trim(albumText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myArtist = Trim(artistText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackTile = Trim(titleText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackGenre = genreText.Text.ToString()
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackPosition = Trim(TrackText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackYear = Trim(yearText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myComment = Trim(commentText.Text)
+        ' The entry written is myTags(indexTag + 1), the chosen row's own.
+        My.Forms.mainfrm.myTags(indexTag + 1).isCustom = True
+        My.Forms.mainfrm.myTags(indexTag + 1).myAlbum = Trim(albumText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myArtist = Trim(artistText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackTile = Trim(titleText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackGenre = genreText.Text.ToString()
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackPosition = Trim(TrackText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackYear = Trim(yearText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myComment = Trim(commentText.Text)
         My.Forms.mainfrm.myPicTags(indexTag + 1).Image = My.Forms.mainfrm.imageTaggin.Image
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).isTagged = True
+        My.Forms.mainfrm.myTags(indexTag + 1).isTagged = True
         ' The title column (SubItems(2)) changes only when TitleCheck is on.
         If AppConfig.TitleCheck = True Then
             My.Forms.mainfrm.mergeList.Items(indexTag).SubItems(2).Text = My.Forms.mainfrm.myTags(indexTag + 1).myTrackTile
@@ -47,15 +46,15 @@ Public Class tagfrm
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         ' The edited entry is marked custom before the loop, so the loop below keeps its dialog
         ' title and track number rather than reading them from the file.
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).isCustom = True
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myAlbum = Trim(albumText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myArtist = Trim(artistText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackTile = Trim(titleText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackGenre = genreText.Text.ToString()
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackPosition = Trim(TrackText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myTrackYear = Trim(yearText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).myComment = Trim(commentText.Text)
-        My.Forms.mainfrm.myTags(indexTag + 1 + My.Forms.mainfrm.mergeList.TopItem.Index).isTagged = True
+        My.Forms.mainfrm.myTags(indexTag + 1).isCustom = True
+        My.Forms.mainfrm.myTags(indexTag + 1).myAlbum = Trim(albumText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myArtist = Trim(artistText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackTile = Trim(titleText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackGenre = genreText.Text.ToString()
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackPosition = Trim(TrackText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myTrackYear = Trim(yearText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).myComment = Trim(commentText.Text)
+        My.Forms.mainfrm.myTags(indexTag + 1).isTagged = True
         ' Starts at 1 because list item I - 1 pairs with myTags(I); slot 0 is never written here.
         For I As Integer = 1 To My.Forms.mainfrm.myTags.Length - 1
             ' Only entries not yet customised get their title and track number from the file;
