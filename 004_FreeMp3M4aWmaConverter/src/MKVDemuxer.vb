@@ -167,7 +167,7 @@ Public Class MKVDemuxer
         Dim data() As Byte
 
 
-        myFile1 = New FileStream(input, FileMode.Open)
+        myFile1 = New FileStream(input, FileMode.Open, FileAccess.Read)
         myBinaryReader = New BinaryReader(myFile1)
         ReDim data(3)
         myFile2 = Nothing
@@ -179,31 +179,38 @@ Public Class MKVDemuxer
         Dim cluster() As Byte
 
         mFirstFrame = 1
-        For j As Integer = 0 To Audio - 1
-            ' Cancelling leaves the loop but still closes both files and returns True, so the
-            ' output holds only the samples written so far.
-            If AppConfig.CancelRequested Then Exit For
-            RaiseEvent working(SkinModule.Percent(j, Audio - 1))
-            myMKV.getSampleInfo(j, sampleNumber, startSample, len, iSize)
-            ReDim cluster(CInt(len))
+        ' An I/O error, such as a full disk that shows when the output is closed, ends the
+        ' extraction with False; the files are closed whatever happens.
+        Try
+            For j As Integer = 0 To Audio - 1
+                ' Cancelling leaves the loop but still closes both files and returns True, so the
+                ' output holds only the samples written so far.
+                If AppConfig.CancelRequested Then Exit For
+                RaiseEvent working(SkinModule.Percent(j, Audio - 1))
+                myMKV.getSampleInfo(j, sampleNumber, startSample, len, iSize)
+                ReDim cluster(CInt(len))
 
 
-            ' iSize from getSampleInfo is used as the absolute file offset of the sample.
-            myFile1.Seek(iSize, SeekOrigin.Begin)
-            cluster = myBinaryReader.ReadBytes(CInt(len))
+                ' iSize from getSampleInfo is used as the absolute file offset of the sample.
+                myFile1.Seek(iSize, SeekOrigin.Begin)
+                cluster = myBinaryReader.ReadBytes(CInt(len))
 
-            If cTemp = "AAC" Then
-                writeAACHeader(cluster, myBinaryWriter)
-            Else
-                myBinaryWriter.Write(cluster, 0, len)
-            End If
+                If cTemp = "AAC" Then
+                    writeAACHeader(cluster, myBinaryWriter)
+                Else
+                    myBinaryWriter.Write(cluster, 0, len)
+                End If
 
-        Next
-        myBinaryWriter.Close()
-        myFile2.Close()
-
-        myBinaryReader.Close()
-        myFile1.Close()
+            Next
+            myBinaryWriter.Close()
+            myFile2.Close()
+        Catch e As IOException
+            Return False
+        Finally
+            myFile2.Close()
+            myBinaryReader.Close()
+            myFile1.Close()
+        End Try
 
         Return True
     End Function

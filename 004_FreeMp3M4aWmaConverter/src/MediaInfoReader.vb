@@ -33,6 +33,15 @@ Public NotInheritable Class MediaInfoReader
         Me.CMD = MediaInfo_New()
     End Sub
 
+    ''' <summary>
+    ''' Frees the native object once the reader is collected; a constructor that failed left no
+    ''' handle to free.
+    ''' </summary>
+    Protected Overrides Sub Finalize()
+        If Me.CMD <> IntPtr.Zero Then MediaInfo_Delete(Me.CMD)
+        MyBase.Finalize()
+    End Sub
+
     Public Function Open(ByVal FileName As String) As Integer
         ' CUInt and CInt are checked conversions. A native result above Int32.MaxValue raises
         ' OverflowException instead of wrapping.

@@ -85,7 +85,7 @@ Public NotInheritable Class MkvAacExtractor
         found = False
         buffer = New Byte(3) {}
         Try
-            stream = New FileStream(fileName, FileMode.Open)
+            stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
             position = 0
             While stream.Position < stream.Length
@@ -154,7 +154,7 @@ Public NotInheritable Class MkvAacExtractor
         Dim bytesRead As Integer = 0
         buffer = New Byte(3) {}
         Try
-            stream = New FileStream(fileName, FileMode.Open)
+            stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
             bytesRead = 0
             stream.Seek(TracksOffset, SeekOrigin.Begin)
@@ -226,10 +226,11 @@ Public NotInheritable Class MkvAacExtractor
         Dim hasSampleSizes As Boolean = False
         Dim atomType, atomSize, versionFlags, entryCount, stscRead, entryIndex, chunkIndex, stcoRead, sampleIndex As Integer
         Try
-            stream = New FileStream(fileName, FileMode.Open)
+            stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
-            position = 0
-            ' Starts just past the trak header, at its first child.
+            position = AtomHeaderSize
+            ' Starts just past the trak header, at its first child; position counts that header,
+            ' as SoundSize does.
             stream.Seek(SoundOffset + AtomHeaderSize, SeekOrigin.Begin)
             While position < SoundSize
                 buffer = reader.ReadBytes(4)
@@ -264,6 +265,7 @@ Public NotInheritable Class MkvAacExtractor
                         Array.Reverse(buffer)
                     End If
                     entryCount = BitConverter.ToInt32(buffer, 0)
+                    position += AtomHeaderSize
                     ' Each stsc entry is 12 bytes, and the count is checked against the bytes left
                     ' in Long to avoid overflow.
                     If entryCount < 0 OrElse CLng(entryCount) * 12 > stream.Length - stream.Position Then
@@ -299,11 +301,12 @@ Public NotInheritable Class MkvAacExtractor
                     position += AtomHeaderSize
                     stcoRead += AtomHeaderSize * 2
                     ' stcoRead now covers the 16 bytes before the first offset, and the remaining
-                    ' bytes must exist in the file.
+                    ' bytes must exist in the file. The table keeps two zero slots past the offsets,
+                    ' as ExtractAacFile stops two short of its upper bound, at the last chunk.
                     If atomSize < stcoRead OrElse atomSize - stcoRead > stream.Length - stream.Position Then
                         Throw New InvalidDataException()
                     End If
-                    ChunkOffsets = New Integer(CInt(atomSize / 4)) {}
+                    ChunkOffsets = New Integer((atomSize - stcoRead) \ 4 + 1) {}
                     chunkIndex = 0
                     While stcoRead < atomSize
                         buffer = reader.ReadBytes(4)
@@ -394,7 +397,7 @@ Public NotInheritable Class MkvAacExtractor
             Try
                 outStream = New FileStream(outputFile, FileMode.Create)
                 writer = New BinaryWriter(outStream)
-                inStream = New FileStream(sourceFile, FileMode.Open)
+                inStream = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
                 reader = New BinaryReader(inStream)
                 inStream.Seek(ChunkOffsets(0), SeekOrigin.Begin)
                 chunkPosition = 0

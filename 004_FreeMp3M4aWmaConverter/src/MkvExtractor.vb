@@ -132,11 +132,15 @@ Public NotInheritable Class MkvExtractor
             Return False
         End If
 
+        ' getInfoTrack hands back the channels and the sample rate in trackId and trackType.
+        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(trackType)
+        _channelConfig = trackId
+
         myMKV.getDuration(duration)
         myMKV.getSampleCount(sampleCount)
 
         inStream = Nothing
-        inStream = New FileStream(sourceFile, FileMode.Open)
+        inStream = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
         reader = New BinaryReader(inStream)
         buffer = New Byte(3) {}
         outStream = Nothing
@@ -146,31 +150,39 @@ Public NotInheritable Class MkvExtractor
         _isExtracting = True
 
         ' With zero samples the loop never runs and an empty output file is left. CInt throws
-        ' OverflowException if the count exceeds Int32.MaxValue.
-        For index = 0 To CInt(sampleCount - 1)
-            ' Cancelling leaves the loop but still closes both files and returns True, so a
-            ' partial output remains.
-            If AppConfig.CancelRequested Then
-                Exit For
-            End If
-            RaiseEvent Progress(CInt(SkinModule.Percent(index, sampleCount - 1)))
-            myMKV.getSampleInfo(index, sampleTime, sampleDuration, sampleSize, samplePosition)
-            sampleData = New Byte(CInt(sampleSize)) {}
-            ' Each sample is read at its absolute position from the demuxer's index rather than
-            ' sequentially.
-            inStream.Seek(samplePosition, SeekOrigin.Begin)
-            sampleData = reader.ReadBytes(CInt(sampleSize))
-            If outputFormat = LookupStrings.LookupString(-279415728) Then
-                Me.WriteAdtsFrame(sampleData, writer)
-            Else
-                writer.Write(sampleData, 0, CInt(sampleSize - 1))
-            End If
-        Next
+        ' OverflowException if the count exceeds Int32.MaxValue. An I/O error, such as a full disk
+        ' that shows when the output is closed, returns False; the files are closed whatever
+        ' happens.
+        Try
+            For index = 0 To CInt(sampleCount - 1)
+                ' Cancelling leaves the loop but still closes both files and returns True, so a
+                ' partial output remains.
+                If AppConfig.CancelRequested Then
+                    Exit For
+                End If
+                RaiseEvent Progress(CInt(SkinModule.Percent(index, sampleCount - 1)))
+                myMKV.getSampleInfo(index, sampleTime, sampleDuration, sampleSize, samplePosition)
+                sampleData = New Byte(CInt(sampleSize)) {}
+                ' Each sample is read at its absolute position from the demuxer's index rather than
+                ' sequentially.
+                inStream.Seek(samplePosition, SeekOrigin.Begin)
+                sampleData = reader.ReadBytes(CInt(sampleSize))
+                If outputFormat = LookupStrings.LookupString(-279415728) Then
+                    Me.WriteAdtsFrame(sampleData, writer)
+                Else
+                    writer.Write(sampleData, 0, CInt(sampleSize))
+                End If
+            Next
 
-        writer.Close()
-        outStream.Close()
-        reader.Close()
-        inStream.Close()
+            writer.Close()
+            outStream.Close()
+        Catch ex As IOException
+            Return False
+        Finally
+            outStream.Close()
+            reader.Close()
+            inStream.Close()
+        End Try
         Return True
     End Function
 
@@ -204,17 +216,16 @@ Public NotInheritable Class MkvExtractor
         Dim header As Long
         Dim frameLength As Integer = frame.Length
         header = 0
-        ' Fields in order are syncword 0xFFF, MPEG-4 id, layer 0, no CRC, profile 1 (AAC LC),
-        ' sampling index 4 (44.1 kHz), private bit, channel configuration 2 and four flag bits.
-        ' Every frame gets these fixed values whatever the track holds.
+        ' Fields in order are syncword 0xFFF, MPEG-4 id, layer 0, no CRC, profile 1 (AAC LC), the
+        ' track's sampling index, private bit, the track's channel configuration and four flag bits.
         header = PackBits(header, 12, 4095)
         header = PackBits(header, 1, 0)
         header = PackBits(header, 2, 0)
         header = PackBits(header, 1, 1)
         header = PackBits(header, 2, 1)
-        header = PackBits(header, 4, 4)
+        header = PackBits(header, 4, _sampleRateIndex)
         header = PackBits(header, 1, 0)
-        header = PackBits(header, 3, 2)
+        header = PackBits(header, 3, _channelConfig)
         header = PackBits(header, 1, 0)
         header = PackBits(header, 1, 0)
         header = PackBits(header, 1, 0)

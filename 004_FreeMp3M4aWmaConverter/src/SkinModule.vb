@@ -75,7 +75,7 @@ Module SkinModule
     ''' </summary>
     Function ShellOpen(ByVal file As String, ByVal folder As String, ByVal parameters As String) As Long
         Dim handle As Integer
-        Return ShellExecute(handle, LookupStrings.LookupString(-279422818), file, "", folder, 1)
+        Return ShellExecute(handle, LookupStrings.LookupString(-279422818), file, parameters, folder, 1)
     End Function
     ''' <summary>
     ''' Integer division splits the seconds into parts. For example, 3725 gives 1 hour, 2 minutes

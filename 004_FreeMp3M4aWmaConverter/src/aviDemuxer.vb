@@ -190,7 +190,7 @@ Public Class aviDemuxer
 
         Try
             ' Create input file stream
-            disk = New FileStream(input, FileMode.Open)
+            disk = New FileStream(input, FileMode.Open, FileAccess.Read)
             brain = New BinaryReader(disk)
             Dim fileSize As Long = disk.Length
             Dim fileLeft As Long = fileSize
@@ -263,7 +263,7 @@ Public Class aviDemuxer
         scanRawboolean = True
         Try
             ' Create input file stream
-            disk = New FileStream(input, FileMode.Open)
+            disk = New FileStream(input, FileMode.Open, FileAccess.Read)
             brain = New BinaryReader(disk)
             ' FileMode.Create truncates an existing output file before any audio is known to
             ' exist.
@@ -528,6 +528,7 @@ Public Class aviDemuxer
         ' pin the memory and do the translation
         Dim hGlobalStream As GCHandle = GCHandle.Alloc(Block, GCHandleType.Pinned)
         MYSTREAMS(CurrentStream) = DirectCast(Marshal.PtrToStructure(hGlobalStream.AddrOfPinnedObject, stStm.GetType), AVISTREAMHEADER)
+        hGlobalStream.Free()
 
         If (MYSTREAMS(CurrentStream).fccType = streamtypeVIDEO) Then
             HASVideo = True
@@ -582,6 +583,12 @@ Public Class aviDemuxer
                 Return 7
             Case 16000
                 Return 8
+            Case 12000
+                Return 9
+            Case 11025
+                Return 10
+            Case 8000
+                Return 11
         End Select
     End Function
 
@@ -671,11 +678,12 @@ Public Class aviDemuxer
 
             ' This branch uses only a JUNK chunk in a stream list after its strh.
             ' inStreamDecodeHeader is cleared at every LIST and after one such JUNK. Bytes 8 to 11
-            ' become the data chunk id for that stream; 0 or 1 keeps the default id.
+            ' become the data chunk id for that stream; 0 or 1, or a JUNK too short to hold them,
+            ' keeps the default id.
             If (scanRawboolean And inStreamDecodeHeader) Then
 
                 Dim Block() As Byte
-                Block = readChunk(paddedLength, 0, fis, dis)
+                Block = readChunk(paddedLength, 12, fis, dis)
 
                 Dim Tracknumber As Integer
                 Dim cbyts(3) As Byte

@@ -91,7 +91,7 @@ Public Class mp4Demuxer
         Dim FoundMOOV As Boolean = False
         Dim data(3) As Byte
         Try
-            inData = New FileStream(input, FileMode.Open)
+            inData = New FileStream(input, FileMode.Open, FileAccess.Read)
             sdata = New BinaryReader(inData)
             currentPos = 0
 
@@ -140,6 +140,11 @@ Public Class mp4Demuxer
                     isMoovFound = True
                 End If
 
+                ' Sizes below 8 stop the walk: 0 (atom runs to end of file), 1 (64-bit size
+                ' follows) and values above Int32.MaxValue that read as negative.
+                If atomSize - 8 < 0 Then
+                    Exit While
+                End If
                 ' The size includes the 8 bytes already read, so only the body is skipped.
                 currentPos += (atomSize - 8)
                 inData.Seek(CLng(atomSize - 8), SeekOrigin.Current)
@@ -150,8 +155,8 @@ Public Class mp4Demuxer
 
 
         Catch exc As Exception
-            sdata.Close()
-            inData.Close()
+            If sdata IsNot Nothing Then sdata.Close()
+            If inData IsNot Nothing Then inData.Close()
 
             retVal = False
             GoTo patlayan
@@ -176,7 +181,7 @@ patlayan:
         Dim currentPos As Integer = 0
         Dim data(3) As Byte
         Try
-            inData = New FileStream(input, FileMode.Open)
+            inData = New FileStream(input, FileMode.Open, FileAccess.Read)
             sdata = New BinaryReader(inData)
             currentPos = 0
             inData.Seek(moovLocation, SeekOrigin.Begin)
@@ -243,8 +248,8 @@ patlayan:
 
         Catch exc As Exception
 
-            sdata.Close()
-            inData.Close()
+            If sdata IsNot Nothing Then sdata.Close()
+            If inData IsNot Nothing Then inData.Close()
 
             retVal = False
 
@@ -272,11 +277,11 @@ patlayan:
         Dim foundStsz As Boolean = False
 
         Try
-            inData = New FileStream(input, FileMode.Open)
+            inData = New FileStream(input, FileMode.Open, FileAccess.Read)
             sdata = New BinaryReader(inData)
-            nowReading = 0
+            nowReading = ATOM_PREAMBLE_SIZE
 
-            ' Skips the trak header, so nowReading counts from its first child.
+            ' Skips the trak header, which nowReading counts like audioTrakSize does.
             inData.Seek(audioTrakLocation + ATOM_PREAMBLE_SIZE, SeekOrigin.Begin)
 
             While nowReading < audioTrakSize
@@ -336,6 +341,7 @@ patlayan:
                         Array.Reverse(data)
                     End If
                     nSampleToChunk = BitConverter.ToInt32(data, 0)
+                    nowReading += ATOM_PREAMBLE_SIZE
                     ' 16 is 8 header bytes plus version/flags plus the entry count, and each entry
                     ' is 12 bytes. An atom of 40 bytes allows at most 2 entries.
                     If nSampleToChunk < 0 OrElse nSampleToChunk > (atomSize - 16) \ 12 Then
@@ -374,12 +380,14 @@ patlayan:
 
                     nowReading += ATOM_PREAMBLE_SIZE
                     ' Version/flags and the entry count are skipped. Addresses are read until the
-                    ' atom's declared size is used up, so the count field is not consulted.
+                    ' atom's declared size is used up, so the count field is not consulted. The
+                    ' table keeps two zero slots past them: convertnow stops two short of its
+                    ' upper bound, at the last chunk.
                     data = sdata.ReadBytes(4)
                     data = sdata.ReadBytes(4)
                     nowReading += ATOM_PREAMBLE_SIZE
                     nowreadingSTCO += (ATOM_PREAMBLE_SIZE * 2)
-                    ReDim listChunksAddress((atomSize / 4))
+                    ReDim listChunksAddress((atomSize - nowreadingSTCO) \ 4 + 1)
                     Dim jm As Integer = 0
                     While (nowreadingSTCO < atomSize)
                         data = sdata.ReadBytes(4)
@@ -444,8 +452,8 @@ ker:
         Catch exc As Exception
 
 
-            sdata.Close()
-            inData.Close()
+            If sdata IsNot Nothing Then sdata.Close()
+            If inData IsNot Nothing Then inData.Close()
 
             retVal = False
 
@@ -480,7 +488,7 @@ patlayan:
                         outFile = New FileStream(output, FileMode.Create)
                         outData = New BinaryWriter(outFile)
 
-                        inDataF = New FileStream(input, FileMode.Open)
+                        inDataF = New FileStream(input, FileMode.Open, FileAccess.Read)
                         sdata = New BinaryReader(inDataF)
 
 
@@ -490,9 +498,8 @@ patlayan:
                         nowSample = 0
                         For i As Integer = 0 To listChunksAddress.GetUpperBound(0) - 2
                             ' Cancelling leaves the loop but still closes both files and returns
-                            ' 0. So does the last sample: the table has empty slots past the
-                            ' last chunk.
-                            If AppConfig.CancelRequested Or nowSample >= sampleCount Then Exit For
+                            ' 0.
+                            If AppConfig.CancelRequested Then Exit For
                             RaiseEvent working(SkinModule.Percent(i, listChunksAddress.GetUpperBound(0) - 2))
                             nowAddress = listChunksAddress(i)
                             sampleToCome = nowSize
@@ -532,11 +539,11 @@ patlayan:
 
                         Return 0
                     Catch exc As Exception
-                        outData.Close()
-                        outFile.Close()
+                        If outData IsNot Nothing Then outData.Close()
+                        If outFile IsNot Nothing Then outFile.Close()
 
-                        sdata.Close()
-                        inDataF.Close()
+                        If sdata IsNot Nothing Then sdata.Close()
+                        If inDataF IsNot Nothing Then inDataF.Close()
                     End Try
 
                 End If

@@ -69,6 +69,13 @@ void *MediaInfo_New(void)
     return call == NULL ? NULL : call();
 }
 
+void MediaInfo_Delete(void *handle)
+{
+    void (*call)(void *) = function("MediaInfo_Delete");
+    if (call != NULL && handle != NULL)
+        call(handle);
+}
+
 size_t MediaInfo_Open(void *handle, const unsigned char *file)
 {
     size_t (*call)(void *, const wchar_t *) = function("MediaInfo_Open");
