@@ -47,6 +47,8 @@ Public NotInheritable Class MkvAacExtractor
     Friend Shared SoundSize As Integer = 0
     Friend Shared SampleCount As Integer = 0
     Friend Shared _lastIndex As Integer = 0
+    Private Shared _sampleRateIndex As Integer
+    Private Shared _channelConfig As Integer
 
     ''' <summary>
     ''' Clears the Shared results of any earlier run, because the parse steps pass offsets and
@@ -141,8 +143,8 @@ Public NotInheritable Class MkvAacExtractor
     End Function
 
     ''' <summary>
-    ''' Scans the children of moov for the sound trak and stores its offset and size. Needs
-    ''' TracksOffset and TracksSize from HasSegmentInfo.
+    ''' Scans the children of moov for the sound trak and stores its offset and size, and the rate
+    ''' index and channels of its mp4a entry. Needs TracksOffset and TracksSize from HasSegmentInfo.
     ''' </summary>
     Public Shared Function FindSoundTrack(ByVal fileName As String) As Boolean
         Dim bufferSize As Integer
@@ -181,12 +183,17 @@ Public NotInheritable Class MkvAacExtractor
                     Throw New InvalidDataException()
                 End If
                 If atomType = TrakAtom Then
-                    ' Reads the whole trak body. The first trak whose body holds the expected
-                    ' bytes at fixed positions 148 to 151 is taken, and a body shorter than 152
-                    ' bytes throws and yields False.
+                    ' Reads the whole trak body. The first trak whose hdlr box names the handler
+                    ' type soun, after its version/flags and pre_defined words, is taken. Its mp4a
+                    ' entry holds the channel count at 20 and the rate's integer part at 28.
                     Dim trackData As Byte() = New Byte(atomSize - AtomHeaderSize - 1) {}
                     trackData = reader.ReadBytes(atomSize - AtomHeaderSize)
-                    If trackData(148) = 115 And trackData(149) = 111 And trackData(150) = 117 And trackData(151) = 110 Then
+                    Dim text As String = System.Text.Encoding.ASCII.GetString(trackData)
+                    Dim handler As Integer = text.IndexOf("hdlr")
+                    If handler >= 0 AndAlso Mid(text, handler + 13, 4) = "soun" Then
+                        Dim mp4a As Integer = text.IndexOf("mp4a")
+                        _channelConfig = BytesToInt({trackData(mp4a + 20), trackData(mp4a + 21)})
+                        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(BytesToInt({trackData(mp4a + 28), trackData(mp4a + 29)}))
                         ' For example, moov at 1000 with this trak as its first child gives
                         ' SoundOffset 1008, pointing at the trak header.
                         SoundOffset = TracksOffset + offset
@@ -488,7 +495,8 @@ Public NotInheritable Class MkvAacExtractor
     End Function
 
     ''' <summary>
-    ''' Writes a fixed 7-byte ADTS header (no CRC, AAC LC, index 4, 2 channels) and then the frame.
+    ''' Writes a 7-byte ADTS header (no CRC, AAC LC, the trak's rate index and channels) and then the
+    ''' frame.
     ''' Frame length counts the header, so payloads up to 8184 bytes fit. Empty frames are skipped
     ''' and a write IOException is swallowed.
     ''' </summary>
@@ -504,9 +512,9 @@ Public NotInheritable Class MkvAacExtractor
         header = PackBits(header, 2, 0)
         header = PackBits(header, 1, 1)
         header = PackBits(header, 2, 1)
-        header = PackBits(header, 4, 4)
+        header = PackBits(header, 4, _sampleRateIndex)
         header = PackBits(header, 1, 0)
-        header = PackBits(header, 3, 2)
+        header = PackBits(header, 3, _channelConfig)
         header = PackBits(header, 1, 0)
         header = PackBits(header, 1, 0)
         header = PackBits(header, 1, 0)
