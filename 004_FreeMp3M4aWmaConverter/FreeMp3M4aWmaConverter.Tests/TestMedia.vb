@@ -26,7 +26,7 @@ Module TestMedia
             Make("j.aac", "-i """ & Sample("j.mkv") & """ -c copy")
             Make("k.mkv", String.Format(Sine, 440, 2) & "-ac 2 -ar 48000 -c:a ac3")
             Make("k.ac3", "-i """ & Sample("k.mkv") & """ -c copy")
-            Make("l.m4a", String.Format(Sine, 660, 2) & "-ac 2 -ar 48000 -c:a aac")
+            Make("l.m4a", String.Format(Sine, 660, 2) & "-ac 1 -ar 48000 -c:a aac")
             Make("long.wav", String.Format(Sine, 440, 1800) & "-ac 1 -ar 8000")
         End If
         Return _folder
