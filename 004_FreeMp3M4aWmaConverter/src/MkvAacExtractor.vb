@@ -185,23 +185,14 @@ Public NotInheritable Class MkvAacExtractor
                 If atomType = TrakAtom Then
                     ' Reads the whole trak body. The first trak whose hdlr box names the handler
                     ' type soun, after its version/flags and pre_defined words, is taken. Its mp4a
-                    ' entry holds the rate's integer part at 28; the channels come from the
-                    ' AudioSpecificConfig in esds, as in mp4Demuxer.
+                    ' entry holds the rate's integer part at 28; the channels come from esds.
                     Dim trackData As Byte() = New Byte(atomSize - AtomHeaderSize - 1) {}
                     trackData = reader.ReadBytes(atomSize - AtomHeaderSize)
                     Dim text As String = System.Text.Encoding.ASCII.GetString(trackData)
                     Dim handler As Integer = text.IndexOf("hdlr")
                     If handler >= 0 AndAlso Mid(text, handler + 13, 4) = "soun" Then
                         Dim mp4a As Integer = text.IndexOf("mp4a")
-                        Dim config As Integer = text.IndexOf("esds") + 8
-                        For Each fields As Integer In {3, 13, 0}
-                            config += 1
-                            While trackData(config) >= 128
-                                config += 1
-                            End While
-                            config += 1 + fields
-                        Next
-                        _channelConfig = (trackData(config + 1) >> 3) And 15
+                        _channelConfig = mp4Demuxer.getChannelsFromEsds(trackData)
                         _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(BytesToInt({trackData(mp4a + 28), trackData(mp4a + 29)}))
                         ' For example, moov at 1000 with this trak as its first child gives
                         ' SoundOffset 1008, pointing at the trak header.

@@ -221,20 +221,9 @@ patlayan:
                     Dim text As String = Encoding.ASCII.GetString(buffer)
                     Dim hdlr As Integer = text.IndexOf("hdlr")
                     If hdlr >= 0 AndAlso Mid(text, hdlr + 13, 4) = "soun" Then
-                        ' mp4a holds the rate's integer part at 28. Its channel count is often
-                        ' the template value 2, so the channels come from the AudioSpecificConfig
-                        ' in esds, past the ES and decoder config descriptors' fixed fields (3
-                        ' and 13 bytes); a descriptor's length bytes with the top bit set go on.
+                        ' mp4a holds the rate's integer part at 28; the channels come from esds.
                         Dim mp4a As Integer = text.IndexOf("mp4a")
-                        Dim config As Integer = text.IndexOf("esds") + 8
-                        For Each fields As Integer In {3, 13, 0}
-                            config += 1
-                            While buffer(config) >= &H80
-                                config += 1
-                            End While
-                            config += 1 + fields
-                        Next
-                        _channelConfig = (buffer(config + 1) >> 3) And 15
+                        _channelConfig = getChannelsFromEsds(buffer)
                         _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(bytesToInt({buffer(mp4a + 28), buffer(mp4a + 29)}))
                         ' nowReading has not yet been advanced past this atom, so this is the
                         ' offset of the trak's own header. Example: moov at 32 with trak as its
@@ -582,6 +571,23 @@ patlayan:
         m = m >> 32 - length
         x = x << length Or ((value And m))
         Return x
+    End Function
+
+    ''' <summary>
+    ''' The channel configuration of the AudioSpecificConfig in a trak's esds, past the ES and
+    ''' decoder config descriptors' fixed fields (3 and 13 bytes); a descriptor's length bytes with
+    ''' the top bit set go on. mp4a's own channel count is often the template value 2.
+    ''' </summary>
+    Friend Shared Function getChannelsFromEsds(ByVal trak() As Byte) As Integer
+        Dim config As Integer = Encoding.ASCII.GetString(trak).IndexOf("esds") + 8
+        For Each fields As Integer In {3, 13, 0}
+            config += 1
+            While trak(config) >= &H80
+                config += 1
+            End While
+            config += 1 + fields
+        Next
+        Return (trak(config + 1) >> 3) And 15
     End Function
 
     Private Shared Sub checkAtomSize(ByVal atomSize As Integer, ByVal stream As Stream)
