@@ -14,8 +14,8 @@ Public Class ConversionTests
         AppConfig.SaveToSourceFolder = False
         AppConfig.CancelRequested = False
         AppConfig.SelectedFormat = 0
-        AppConfig.Layout = New AppConfig.Mp3Options
-        AppConfig.Window = New AppConfig.WmaOptions
+        AppConfig.Mp3 = New AppConfig.Mp3Options
+        AppConfig.Wma = New AppConfig.WmaOptions
     End Sub
 
     Private Shared Function Tagged(ByVal title As String) As tagInfoMemory

@@ -26,12 +26,12 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub LoadPresetFillsLayoutFromItsSection()
+    Public Sub LoadPresetFillsTheMp3SettingsFromItsSection()
         File.WriteAllLines(IniFile.SettingsFile, {"[Other]", "Size=64", "[Studio]", "Size=256", "Mode=Mono", "Variable=1"})
-        AppConfig.Layout.Size = 128
-        AppConfig.Layout.Rate = 44100
+        AppConfig.Mp3.Size = 128
+        AppConfig.Mp3.Rate = 44100
         Call New ConversionWorker().LoadPreset("Studio")
-        Assert.Equal("256|Mono|1|44100", String.Join("|", AppConfig.Layout.Size, AppConfig.Layout.Mode, AppConfig.Layout.Variable, AppConfig.Layout.Rate))
+        Assert.Equal("256|Mono|1|44100", String.Join("|", AppConfig.Mp3.Size, AppConfig.Mp3.Mode, AppConfig.Mp3.Variable, AppConfig.Mp3.Rate))
     End Sub
 
     ''' <summary>

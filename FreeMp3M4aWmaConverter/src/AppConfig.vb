@@ -42,15 +42,15 @@ Public NotInheritable Class AppConfig
     ''' Set by Cancel; the demuxers stop at their next block and the worker at its next file.
     ''' </summary>
     Friend Shared CancelRequested As Boolean
-    Friend Shared Layout As New Mp3Options
-    Friend Shared Panel As New OggOptions
-    Friend Shared Window As New WmaOptions
+    Friend Shared Mp3 As New Mp3Options
+    Friend Shared Ogg As New OggOptions
+    Friend Shared Wma As New WmaOptions
     Friend Shared Timer As New TimerOptions
 
     ''' <summary>
     ''' The MP3 settings, in the order of setMp3Parameters: Size is the bit rate, Mode the channel
     ''' mode, Rate the sampling frequency, Variable 1 for VBR with Level the highest bit rate and
-    ''' Prefix the method, as BuildLayoutKey shows.
+    ''' Prefix the method, as BuildMp3Key shows.
     ''' </summary>
     Friend NotInheritable Class Mp3Options
         Public Size As Integer = 128
@@ -80,7 +80,7 @@ Public NotInheritable Class AppConfig
     End Class
 
     ''' <summary>
-    ''' The WMA settings: Size is the bit rate, as BuildWindowKey shows.
+    ''' The WMA settings: Size is the bit rate, as BuildWmaKey shows.
     ''' </summary>
     Friend NotInheritable Class WmaOptions
         Public Size As Integer = 128

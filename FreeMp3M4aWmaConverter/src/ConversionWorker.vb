@@ -81,10 +81,10 @@ Public NotInheritable Class ConversionWorker
         _converter.setTaginfo(tags.myAlbum, tags.myArtist, tags.myComment, tags.myTrackGenre, tags.myTrackTile, tags.myTrackPosition, tags.myTrackYear)
         Dim target As String = Path.Combine(SkinModule.ResolveFolder(file), Path.GetFileNameWithoutExtension(file))
         If AppConfig.SelectedFormat = 1 Then
-            _converter.setWmaParameters(AppConfig.Window.Size, AppConfig.Window.Rate, AppConfig.Window.Channels)
+            _converter.setWmaParameters(AppConfig.Wma.Size, AppConfig.Wma.Rate, AppConfig.Wma.Channels)
             _converter.toWMA(source, target & ".wma")
         Else
-            With AppConfig.Layout
+            With AppConfig.Mp3
                 _converter.setMp3Parameters(.Size, .Mode, .OffsetY, .OffsetX, .Height, .Width, .Variable, .Prefix, .Level, .Caption, .Title, .Rate, .Flags)
             End With
             _converter.toMP3(source, target & ".mp3", 0)
@@ -96,13 +96,13 @@ Public NotInheritable Class ConversionWorker
     End Sub
 
     ''' <summary>
-    ''' Fills AppConfig.Layout from the settings file's section called name: each key is the name of
-    ''' one of Layout's fields, and a missing key leaves that field as it is.
+    ''' Fills AppConfig.Mp3 from the settings file's section called name: each key is the name of
+    ''' one of Mp3's fields, and a missing key leaves that field as it is.
     ''' </summary>
     Public Sub LoadPreset(ByVal name As String)
         For Each field As Reflection.FieldInfo In GetType(AppConfig.Mp3Options).GetFields()
             Dim value As String = IniFile.ReadValue(name, field.Name, "")
-            If value <> "" Then field.SetValue(AppConfig.Layout, Convert.ChangeType(value, field.FieldType, Globalization.CultureInfo.InvariantCulture))
+            If value <> "" Then field.SetValue(AppConfig.Mp3, Convert.ChangeType(value, field.FieldType, Globalization.CultureInfo.InvariantCulture))
         Next
     End Sub
 

@@ -8,7 +8,7 @@ Module SkinModule
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Int32, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Int32) As Int32
     Private Declare Function GetDesktopWindow Lib "user32" Alias "GetDesktopWindow" () As Long
 
-    Public Settings As New ConversionWorker
+    Public Worker As New ConversionWorker
 
     ''' <summary>
     ''' Scans from the end for the last separator and keeps everything up to and including it, so
@@ -205,7 +205,7 @@ Module SkinModule
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422764), "")
         If value <> "" Then
             AppConfig.PresetName = value
-            ' A separate worker loads the preset rather than the module-level Settings instance,
+            ' A separate worker loads the preset rather than the module-level Worker instance,
             ' and it is dropped straight after loading.
             Dim worker As New ConversionWorker
             worker.LoadPreset(AppConfig.PresetName)
@@ -214,60 +214,60 @@ Module SkinModule
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422748), "")
         ' Val reads the leading number and yields 0 for non-numeric text, so unlike CInt above it
         ' never throws.
-        If value <> "" Then AppConfig.Layout.Size = Val(value)
+        If value <> "" Then AppConfig.Mp3.Size = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422730), "")
-        If value <> "" Then AppConfig.Layout.Mode = value
+        If value <> "" Then AppConfig.Mp3.Mode = value
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422976), "")
-        If value <> "" Then AppConfig.Layout.OffsetY = Val(value)
+        If value <> "" Then AppConfig.Mp3.OffsetY = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422948), "")
-        If value <> "" Then AppConfig.Layout.OffsetX = Val(value)
+        If value <> "" Then AppConfig.Mp3.OffsetX = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422942), "")
-        If value <> "" Then AppConfig.Layout.Rate = Val(value)
+        If value <> "" Then AppConfig.Mp3.Rate = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422914), "")
-        If value <> "" Then AppConfig.Layout.Level = Val(value)
+        If value <> "" Then AppConfig.Mp3.Level = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422901), "")
-        If value <> "" Then AppConfig.Layout.Caption = value
+        If value <> "" Then AppConfig.Mp3.Caption = value
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422876), "")
-        If value <> "" Then AppConfig.Layout.Height = Val(value)
+        If value <> "" Then AppConfig.Mp3.Height = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422857), "")
-        If value <> "" Then AppConfig.Layout.Width = Val(value)
+        If value <> "" Then AppConfig.Mp3.Width = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422079), "")
-        If value <> "" Then AppConfig.Layout.Title = value
+        If value <> "" Then AppConfig.Mp3.Title = value
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422061), "")
-        If value <> "" Then AppConfig.Layout.Variable = Val(value)
+        If value <> "" Then AppConfig.Mp3.Variable = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422047), "")
-        If value <> "" Then AppConfig.Layout.Flags = Val(value)
+        If value <> "" Then AppConfig.Mp3.Flags = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422019), "")
-        If value <> "" Then AppConfig.Layout.Prefix = value
+        If value <> "" Then AppConfig.Mp3.Prefix = value
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422006), "")
-        If value <> "" Then AppConfig.Panel.Size = Val(value)
+        If value <> "" Then AppConfig.Ogg.Size = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421980), "")
-        If value <> "" Then AppConfig.Panel.Channels = Val(value)
+        If value <> "" Then AppConfig.Ogg.Channels = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421962), "")
-        If value <> "" Then AppConfig.Panel.Rate = Val(value)
+        If value <> "" Then AppConfig.Ogg.Rate = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422206), "")
-        If value <> "" Then AppConfig.Panel.Level = Val(value)
+        If value <> "" Then AppConfig.Ogg.Level = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422177), "")
-        If value <> "" Then AppConfig.Panel.Quality = Val(value)
+        If value <> "" Then AppConfig.Ogg.Quality = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422156), "")
         If value <> "" Then
             ' Only the two recognised tokens change the flag. Any other text leaves it as it was.
-            If value = LookupStrings.LookupString(-279416049) Then AppConfig.Panel.UseFixed = False
-            If value = LookupStrings.LookupString(-279419937) Then AppConfig.Panel.UseFixed = True
+            If value = LookupStrings.LookupString(-279416049) Then AppConfig.Ogg.UseFixed = False
+            If value = LookupStrings.LookupString(-279419937) Then AppConfig.Ogg.UseFixed = True
         End If
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422138), "")
         If value <> "" Then
-            If value = LookupStrings.LookupString(-279416049) Then AppConfig.Panel.UseVariable = False
-            If value = LookupStrings.LookupString(-279419937) Then AppConfig.Panel.UseVariable = True
+            If value = LookupStrings.LookupString(-279416049) Then AppConfig.Ogg.UseVariable = False
+            If value = LookupStrings.LookupString(-279419937) Then AppConfig.Ogg.UseVariable = True
         End If
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422124), "")
-        If value <> "" Then AppConfig.Panel.FixedValue = Val(value)
+        If value <> "" Then AppConfig.Ogg.FixedValue = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422110), "")
-        If value <> "" Then AppConfig.Window.Size = Val(value)
+        If value <> "" Then AppConfig.Wma.Size = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422095), "")
-        If value <> "" Then AppConfig.Window.Channels = Val(value)
+        If value <> "" Then AppConfig.Wma.Channels = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422336), "")
-        If value <> "" Then AppConfig.Window.Rate = Val(value)
+        If value <> "" Then AppConfig.Wma.Rate = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279422319), LookupStrings.LookupString(-279422309), "")
         If value <> "" Then AppConfig.Timer.FixedValue = Val(value)
         value = IniFile.ReadValue(LookupStrings.LookupString(-279422319), LookupStrings.LookupString(-279415967), "")
@@ -316,39 +316,39 @@ Module SkinModule
         IniFile.WriteValue(LookupStrings.LookupString(-279419701), LookupStrings.LookupString(-279422778), Trim(AppConfig.Priority.ToString))
 
         IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422764), AppConfig.PresetName)
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422748), Trim(AppConfig.Layout.Size.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422730), Trim(AppConfig.Layout.Mode))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422976), Trim(AppConfig.Layout.OffsetY.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422948), Trim(AppConfig.Layout.OffsetX.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422942), Trim(AppConfig.Layout.Rate.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422914), Trim(AppConfig.Layout.Level.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422901), Trim(AppConfig.Layout.Caption))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422876), Trim(AppConfig.Layout.Height.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422857), Trim(AppConfig.Layout.Width.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422079), Trim(AppConfig.Layout.Title))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422061), Trim(AppConfig.Layout.Variable.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422047), Trim(AppConfig.Layout.Flags.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422019), Trim(AppConfig.Layout.Prefix))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422748), Trim(AppConfig.Mp3.Size.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422730), Trim(AppConfig.Mp3.Mode))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422976), Trim(AppConfig.Mp3.OffsetY.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422948), Trim(AppConfig.Mp3.OffsetX.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422942), Trim(AppConfig.Mp3.Rate.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422914), Trim(AppConfig.Mp3.Level.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422901), Trim(AppConfig.Mp3.Caption))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422876), Trim(AppConfig.Mp3.Height.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422857), Trim(AppConfig.Mp3.Width.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422079), Trim(AppConfig.Mp3.Title))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422061), Trim(AppConfig.Mp3.Variable.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422047), Trim(AppConfig.Mp3.Flags.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279415700), LookupStrings.LookupString(-279422019), Trim(AppConfig.Mp3.Prefix))
 
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422006), Trim(AppConfig.Panel.Size.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421980), Trim(AppConfig.Panel.Channels.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421962), Trim(AppConfig.Panel.Rate.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422206), Trim(AppConfig.Panel.Level.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422177), Trim(AppConfig.Panel.Quality.ToString))
-        If AppConfig.Panel.UseFixed = True Then
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422006), Trim(AppConfig.Ogg.Size.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421980), Trim(AppConfig.Ogg.Channels.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279421962), Trim(AppConfig.Ogg.Rate.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422206), Trim(AppConfig.Ogg.Level.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422177), Trim(AppConfig.Ogg.Quality.ToString))
+        If AppConfig.Ogg.UseFixed = True Then
             IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422156), LookupStrings.LookupString(-279419937))
         Else
             IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422156), LookupStrings.LookupString(-279416049))
         End If
-        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422124), Trim(AppConfig.Panel.FixedValue.ToString))
-        If AppConfig.Panel.UseVariable = True Then
+        IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422124), Trim(AppConfig.Ogg.FixedValue.ToString))
+        If AppConfig.Ogg.UseVariable = True Then
             IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422138), LookupStrings.LookupString(-279419937))
         Else
             IniFile.WriteValue(LookupStrings.LookupString(-279419711), LookupStrings.LookupString(-279422138), LookupStrings.LookupString(-279416049))
         End If
-        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422110), Trim(AppConfig.Window.Size.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422095), Trim(AppConfig.Window.Channels.ToString))
-        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422336), Trim(AppConfig.Window.Rate.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422110), Trim(AppConfig.Wma.Size.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422095), Trim(AppConfig.Wma.Channels.ToString))
+        IniFile.WriteValue(LookupStrings.LookupString(-279419713), LookupStrings.LookupString(-279422336), Trim(AppConfig.Wma.Rate.ToString))
         ' Unlike the entries above, the timer values are written without Trim.
         IniFile.WriteValue(LookupStrings.LookupString(-279422319), LookupStrings.LookupString(-279422309), AppConfig.Timer.FixedValue.ToString)
         IniFile.WriteValue(LookupStrings.LookupString(-279422319), LookupStrings.LookupString(-279415967), AppConfig.Timer.Size.ToString)
@@ -384,30 +384,30 @@ Module SkinModule
         End If
     End Function
     ''' <summary>
-    ''' Layout.Variable = 1 adds the prefix and the level. Any other value builds the shorter key
+    ''' Mp3.Variable = 1 adds the prefix and the level. Any other value builds the shorter key
     ''' from size, rate and mode only.
     ''' </summary>
-    Function BuildLayoutKey() As String
-        If AppConfig.Layout.Variable = 1 Then
-            Return AppConfig.Layout.Prefix & LookupStrings.LookupString(-279415113) & AppConfig.Layout.Size.ToString & LookupStrings.LookupString(-279415979) & AppConfig.Layout.Level.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Layout.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Layout.Mode
+    Function BuildMp3Key() As String
+        If AppConfig.Mp3.Variable = 1 Then
+            Return AppConfig.Mp3.Prefix & LookupStrings.LookupString(-279415113) & AppConfig.Mp3.Size.ToString & LookupStrings.LookupString(-279415979) & AppConfig.Mp3.Level.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Mp3.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Mp3.Mode
         End If
-        Return AppConfig.Layout.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Layout.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Layout.Mode
+        Return AppConfig.Mp3.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Mp3.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Mp3.Mode
     End Function
-    Function BuildWindowKey() As String
-        Return AppConfig.Window.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Window.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Window.Channels.ToString & LookupStrings.LookupString(-279422434)
+    Function BuildWmaKey() As String
+        Return AppConfig.Wma.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Wma.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Wma.Channels.ToString & LookupStrings.LookupString(-279422434)
     End Function
     ''' <summary>
     ''' UseFixed is checked first, so when both flags are set the fixed form wins and UseVariable is
     ''' ignored.
     ''' </summary>
-    Function BuildPanelKey() As String
-        If AppConfig.Panel.UseFixed = True Then
-            Return LookupStrings.LookupString(-279422418) & AppConfig.Panel.FixedValue.ToString & LookupStrings.LookupString(-279415113) & AppConfig.Panel.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Panel.Channels.ToString & LookupStrings.LookupString(-279422434)
+    Function BuildOggKey() As String
+        If AppConfig.Ogg.UseFixed = True Then
+            Return LookupStrings.LookupString(-279422418) & AppConfig.Ogg.FixedValue.ToString & LookupStrings.LookupString(-279415113) & AppConfig.Ogg.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Ogg.Channels.ToString & LookupStrings.LookupString(-279422434)
         End If
-        If AppConfig.Panel.UseVariable = True Then
-            Return LookupStrings.LookupString(-279422405) & AppConfig.Panel.Quality.ToString & LookupStrings.LookupString(-279415979) & AppConfig.Panel.Level.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Panel.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Panel.Channels.ToString & LookupStrings.LookupString(-279422434)
+        If AppConfig.Ogg.UseVariable = True Then
+            Return LookupStrings.LookupString(-279422405) & AppConfig.Ogg.Quality.ToString & LookupStrings.LookupString(-279415979) & AppConfig.Ogg.Level.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Ogg.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Ogg.Channels.ToString & LookupStrings.LookupString(-279422434)
         End If
-        Return AppConfig.Panel.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Panel.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Panel.Channels.ToString & LookupStrings.LookupString(-279422434)
+        Return AppConfig.Ogg.Size.ToString & LookupStrings.LookupString(-279422460) & AppConfig.Ogg.Rate.ToString & LookupStrings.LookupString(-279422454) & AppConfig.Ogg.Channels.ToString & LookupStrings.LookupString(-279422434)
     End Function
     ''' <summary>
     ''' After LoadSettings the priority is always between 0 and 8.

@@ -10,7 +10,7 @@ Public Class mainfrm
     ''' </summary>
     Public myTags() As tagInfoMemory = {Nothing}
     Public myPicTags() As PictureBox = {Nothing}
-    Private WithEvents worker As ConversionWorker = SkinModule.Settings
+    Private WithEvents worker As ConversionWorker = SkinModule.Worker
 
     Private Sub mainfrm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         SkinModule.LoadSettings()
