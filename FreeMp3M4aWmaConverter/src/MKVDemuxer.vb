@@ -82,13 +82,13 @@ Public Class MKVDemuxer
 
             For i As Integer = 0 To nTracks - 1
                 Dim strAudioCodecID As String
-                Dim trackLen As Integer
+                Dim trackNumber As Integer
                 Dim nChannels As Integer
                 Dim nSampleRate As Integer
                 Dim title As String
 
                 myMKV.setSelectedTrack(i)
-                myMKV.getInfoTrack(nChannels, nSampleRate, trackLen, strAudioCodecID, title)
+                myMKV.getInfoTrack(nChannels, nSampleRate, trackNumber, strAudioCodecID, title)
                 If title = "" Then
                     My.Forms.TrackSelectForm.TrackComboBox.Items.Add(strAudioCodecID & " (" & nSampleRate.ToString & ", " & nChannels.ToString & " Channels)")
                 Else
@@ -106,9 +106,9 @@ Public Class MKVDemuxer
             Dim nChannels As Integer
             Dim nSampleRate As Integer
             Dim strAudioCodecID As String
-            Dim trackLen As Integer
+            Dim trackNumber As Integer
             Dim title As String
-            myMKV.getInfoTrack(nChannels, nSampleRate, trackLen, strAudioCodecID, title)
+            myMKV.getInfoTrack(nChannels, nSampleRate, trackNumber, strAudioCodecID, title)
             AppConfig.SelectedTrack = 0
         End If
 
@@ -116,38 +116,38 @@ Public Class MKVDemuxer
         Dim nChannels1 As Integer
         Dim nSampleRate1 As Integer
         Dim strAudioCodecID1 As String
-        Dim len1 As Integer
+        Dim trackNumber1 As Integer
         Dim title1 As String
-        myMKV.getInfoTrack(nChannels1, nSampleRate1, len1, strAudioCodecID1, title1)
-        myMKV.readSamplesFromTrack(len1)
+        myMKV.getInfoTrack(nChannels1, nSampleRate1, trackNumber1, strAudioCodecID1, title1)
+        myMKV.readSamplesFromTrack(trackNumber1)
 
-        Dim cTemp As String = ""
+        Dim outputFormat As String = ""
         If strAudioCodecID1 = "A_AC3" Then
-            cTemp = "AC3"
+            outputFormat = "AC3"
         ElseIf strAudioCodecID1 = "A_MP3" Then
-            cTemp = "MP3"
+            outputFormat = "MP3"
         ElseIf strAudioCodecID1 = "A_MPEG/L3" Then
-            cTemp = "MP3"
+            outputFormat = "MP3"
         ElseIf strAudioCodecID1 = "A_MPEG/L2" Then
-            cTemp = "MP3"
+            outputFormat = "MP3"
         ElseIf Left(strAudioCodecID1, 5) = "A_AAC" Then
-            cTemp = "AAC"
+            outputFormat = "AAC"
         ElseIf Left(strAudioCodecID1, 5) = "A_AC3" Then
-            cTemp = "AC3"
+            outputFormat = "AC3"
         ElseIf Left(strAudioCodecID1, 3) = "AC3" Then
-            cTemp = "AC3"
+            outputFormat = "AC3"
         ElseIf Left(strAudioCodecID1, 3) = "MP3" Then
-            cTemp = "MP3"
+            outputFormat = "MP3"
         ElseIf Left(strAudioCodecID1, 10) = "MPEG-4 AAC" Then
-            cTemp = "AAC"
+            outputFormat = "AAC"
         ElseIf Left(strAudioCodecID1, 10) = "MPEG-2 AAC" Then
-            cTemp = "AAC"
+            outputFormat = "AAC"
         End If
 
 
         ' Only AAC and AC3 are extracted. MP3 and unrecognised codecs return False before any file
         ' is opened.
-        If Not cTemp = "AC3" And Not cTemp = "AAC" Then
+        If Not outputFormat = "AC3" And Not outputFormat = "AAC" Then
             Return False
         End If
         _aacProfile = 1
@@ -155,11 +155,11 @@ Public Class MKVDemuxer
         _channelConfig = nChannels1
 
 
-        Dim once As Long
-        Dim Audio As Long
+        Dim duration As Long
+        Dim sampleCount As Long
 
-        myMKV.getDuration(once)
-        myMKV.getSampleCount(Audio)
+        myMKV.getDuration(duration)
+        myMKV.getSampleCount(sampleCount)
 
         Dim myFile1 As FileStream = Nothing, myFile2 As FileStream = Nothing
         Dim myBinaryReader As BinaryReader
@@ -175,27 +175,27 @@ Public Class MKVDemuxer
 
         myFile2 = New FileStream(output, FileMode.Create)
         myBinaryWriter = New BinaryWriter(myFile2)
-        Dim sampleNumber, startSample, len, iSize As Long
+        Dim sampleTime, sampleDuration, len, samplePosition As Long
         Dim cluster() As Byte
 
         mFirstFrame = 1
         ' An I/O error, such as a full disk that shows when the output is closed, ends the
         ' extraction with False; the files are closed whatever happens.
         Try
-            For j As Integer = 0 To Audio - 1
+            For j As Integer = 0 To sampleCount - 1
                 ' Cancelling leaves the loop but still closes both files and returns True, so the
                 ' output holds only the samples written so far.
                 If AppConfig.CancelRequested Then Exit For
-                RaiseEvent working(SkinModule.Percent(j, Audio - 1))
-                myMKV.getSampleInfo(j, sampleNumber, startSample, len, iSize)
+                RaiseEvent working(SkinModule.Percent(j, sampleCount - 1))
+                myMKV.getSampleInfo(j, sampleTime, sampleDuration, len, samplePosition)
                 ReDim cluster(CInt(len))
 
 
-                ' iSize from getSampleInfo is used as the absolute file offset of the sample.
-                myFile1.Seek(iSize, SeekOrigin.Begin)
+                ' getSampleInfo gives the sample's absolute file offset.
+                myFile1.Seek(samplePosition, SeekOrigin.Begin)
                 cluster = myBinaryReader.ReadBytes(CInt(len))
 
-                If cTemp = "AAC" Then
+                If outputFormat = "AAC" Then
                     writeAACHeader(cluster, myBinaryWriter)
                 Else
                     myBinaryWriter.Write(cluster, 0, len)

@@ -64,9 +64,9 @@ Public NotInheritable Class MkvExtractor
         Dim duration, sampleCount As Long
         Dim inStream, outStream As FileStream
         Dim outputFormat As String
-        Dim index, trackId As Integer
+        Dim index, channels As Integer
         Dim codecId As String
-        Dim trackType, trackNumber As Integer
+        Dim sampleRate, trackNumber As Integer
         Dim trackName As String
         Dim trackCount As Integer
         myMKV.getTrackCount(trackCount)
@@ -79,9 +79,9 @@ Public NotInheritable Class MkvExtractor
         If trackCount > 1 Then
             For index = 0 To trackCount - 1
                 myMKV.setSelectedTrack(index)
-                myMKV.getInfoTrack(trackId, trackType, trackNumber, codecId, trackName)
+                myMKV.getInfoTrack(channels, sampleRate, trackNumber, codecId, trackName)
                 If trackName = String.Empty Then
-                    My.Forms.TrackSelectForm.TrackComboBox.Items.Add(codecId & LookupStrings.LookupString(-279415122) & trackType.ToString() & LookupStrings.LookupString(-279415113) & trackId.ToString() & LookupStrings.LookupString(-279415112))
+                    My.Forms.TrackSelectForm.TrackComboBox.Items.Add(codecId & LookupStrings.LookupString(-279415122) & sampleRate.ToString() & LookupStrings.LookupString(-279415113) & channels.ToString() & LookupStrings.LookupString(-279415112))
                 Else
                     My.Forms.TrackSelectForm.TrackComboBox.Items.Add(trackName)
                 End If
@@ -91,14 +91,14 @@ Public NotInheritable Class MkvExtractor
             myMKV.setSelectedTrack(AppConfig.SelectedTrack)
         Else
             myMKV.setSelectedTrack(0)
-            myMKV.getInfoTrack(trackId, trackType, trackNumber, codecId, trackName)
+            myMKV.getInfoTrack(channels, sampleRate, trackNumber, codecId, trackName)
             AppConfig.SelectedTrack = 0
         End If
 
         ' Both branches end here, so the chosen track is selected again and its info reread before
         ' its samples are loaded.
         myMKV.setSelectedTrack(AppConfig.SelectedTrack)
-        myMKV.getInfoTrack(trackId, trackType, trackNumber, codecId, trackName)
+        myMKV.getInfoTrack(channels, sampleRate, trackNumber, codecId, trackName)
         myMKV.readSamplesFromTrack(trackNumber)
 
         ' The codec id is matched exactly first, then by prefixes of 5, 3 and 10 characters. The
@@ -132,9 +132,8 @@ Public NotInheritable Class MkvExtractor
             Return False
         End If
 
-        ' getInfoTrack hands back the channels and the sample rate in trackId and trackType.
-        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(trackType)
-        _channelConfig = trackId
+        _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(sampleRate)
+        _channelConfig = channels
 
         myMKV.getDuration(duration)
         myMKV.getSampleCount(sampleCount)

@@ -4,7 +4,7 @@ Imports System.IO
 ''' Extracts the AAC track of an MP4 file as ADTS frames. State lives in Shared fields, so two
 ''' extractions must not run at once.
 ''' </summary>
-Public NotInheritable Class MkvAacExtractor
+Public NotInheritable Class Mp4AacExtractor
 
     Friend Shared SampleSizes As Integer()
     Friend Shared ChunkOffsets As Integer()
@@ -38,11 +38,11 @@ Public NotInheritable Class MkvAacExtractor
     ''' by the 4-byte type.
     ''' </summary>
     Private Shared AtomHeaderSize As Integer = 8
-    Friend Shared _hasTrackInfo As Boolean = False
-    Friend Shared InfoOffset As Integer = 0
-    Friend Shared InfoSize As Integer = 0
-    Friend Shared TracksOffset As Integer = 0
-    Friend Shared TracksSize As Integer = 0
+    Friend Shared _hasMoov As Boolean = False
+    Friend Shared MdatOffset As Integer = 0
+    Friend Shared MdatSize As Integer = 0
+    Friend Shared MoovOffset As Integer = 0
+    Friend Shared MoovSize As Integer = 0
     Friend Shared SoundOffset As Integer = 0
     Friend Shared SoundSize As Integer = 0
     Friend Shared SampleCount As Integer = 0
@@ -55,11 +55,11 @@ Public NotInheritable Class MkvAacExtractor
     ''' tables to each other only through these fields.
     ''' </summary>
     Public Function ResetAndExtract(ByVal sourceFile As String, ByVal outputFile As String) As Integer
-        _hasTrackInfo = False
-        InfoOffset = 0
-        InfoSize = 0
-        TracksOffset = 0
-        TracksSize = 0
+        _hasMoov = False
+        MdatOffset = 0
+        MdatSize = 0
+        MoovOffset = 0
+        MoovSize = 0
         SoundOffset = 0
         SoundSize = 0
         SampleCount = 0
@@ -75,7 +75,7 @@ Public NotInheritable Class MkvAacExtractor
     ''' Walks the top-level atoms. Returns True only if every type is in the known list and an ftyp
     ''' or moov was seen. It records where the moov atom lies for FindSoundTrack.
     ''' </summary>
-    Public Function HasSegmentInfo(ByVal fileName As String) As Boolean
+    Public Function IsMp4File(ByVal fileName As String) As Boolean
         Dim bufferSize As Integer
         Dim buffer As Byte()
         Dim reader As BinaryReader
@@ -114,14 +114,14 @@ Public NotInheritable Class MkvAacExtractor
                 End If
                 ' The mdat position is recorded but not read by the extraction steps shown.
                 If atomType = MdatAtom Then
-                    InfoOffset = position - AtomHeaderSize
-                    InfoSize = atomSize
+                    MdatOffset = position - AtomHeaderSize
+                    MdatSize = atomSize
                 End If
                 If atomType = MoovAtom Then
                     found = True
-                    TracksOffset = position - AtomHeaderSize
-                    TracksSize = atomSize
-                    _hasTrackInfo = True
+                    MoovOffset = position - AtomHeaderSize
+                    MoovSize = atomSize
+                    _hasMoov = True
                 End If
                 ' Sizes below 8 stop the walk, which covers 0 (atom runs to end of file), 1
                 ' (64-bit size follows) and values above Int32.MaxValue that read as negative.
@@ -144,7 +144,7 @@ Public NotInheritable Class MkvAacExtractor
 
     ''' <summary>
     ''' Scans the children of moov for the sound trak and stores its offset and size, and the rate
-    ''' index and channels of its mp4a entry. Needs TracksOffset and TracksSize from HasSegmentInfo.
+    ''' index and channels of its mp4a entry. Needs MoovOffset and MoovSize from IsMp4File.
     ''' </summary>
     Public Shared Function FindSoundTrack(ByVal fileName As String) As Boolean
         Dim bufferSize As Integer
@@ -159,14 +159,14 @@ Public NotInheritable Class MkvAacExtractor
             stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
             bytesRead = 0
-            stream.Seek(TracksOffset, SeekOrigin.Begin)
+            stream.Seek(MoovOffset, SeekOrigin.Begin)
             Dim offset As Integer = 0
             offset += AtomHeaderSize
             ' Skips moov's own header so the loop starts at its first child, so offset is measured
             ' from the start of moov.
             stream.Seek(AtomHeaderSize, SeekOrigin.Current)
             Dim atomType, atomSize As Integer
-            While offset < TracksSize
+            While offset < MoovSize
                 buffer = reader.ReadBytes(4)
                 If BitConverter.IsLittleEndian Then
                     Array.Reverse(buffer)
@@ -196,7 +196,7 @@ Public NotInheritable Class MkvAacExtractor
                         _sampleRateIndex = aviDemuxer.getIndexFromSampleRate(BytesToInt({trackData(mp4a + 28), trackData(mp4a + 29)}))
                         ' For example, moov at 1000 with this trak as its first child gives
                         ' SoundOffset 1008, pointing at the trak header.
-                        SoundOffset = TracksOffset + offset
+                        SoundOffset = MoovOffset + offset
                         SoundSize = atomSize
                         reader.Close()
                         Return True
@@ -398,7 +398,7 @@ Public NotInheritable Class MkvAacExtractor
         bufferSize = 4096
         buffer = New Byte(3) {}
         ' AndAlso keeps the order, since each step reads offsets the previous one stored.
-        If Me.HasSegmentInfo(sourceFile) AndAlso FindSoundTrack(sourceFile) AndAlso ReadTrackTables(sourceFile) Then
+        If Me.IsMp4File(sourceFile) AndAlso FindSoundTrack(sourceFile) AndAlso ReadTrackTables(sourceFile) Then
             Dim currentChunkSamples, chunkPosition, sampleIndex, samplesInChunk, chunkIndex, entryIndex, sampleInChunk As Integer
             Dim frame As Byte()
             Try
