@@ -30,7 +30,7 @@ Public NotInheritable Class MediaInfoReader
     Private Declare Unicode Function MediaInfo_Count_Get Lib "MediaInfo.DLL" Alias "MediaInfo_Count_Get" (ByVal MediaInfo_Handle As IntPtr, ByVal StreamKind As UIntPtr, ByVal StreamNumber As IntPtr) As UIntPtr
 
     Public Sub New()
-        Me.CMD = MediaInfo_New()
+        Me.Handle = MediaInfo_New()
     End Sub
 
     ''' <summary>
@@ -38,24 +38,24 @@ Public NotInheritable Class MediaInfoReader
     ''' handle to free.
     ''' </summary>
     Protected Overrides Sub Finalize()
-        If Me.CMD <> IntPtr.Zero Then MediaInfo_Delete(Me.CMD)
+        If Me.Handle <> IntPtr.Zero Then MediaInfo_Delete(Me.Handle)
         MyBase.Finalize()
     End Sub
 
     Public Function Open(ByVal FileName As String) As Integer
         ' CUInt and CInt are checked conversions. A native result above Int32.MaxValue raises
         ' OverflowException instead of wrapping.
-        Return CInt(CUInt(MediaInfo_Open(Me.CMD, FileName)))
+        Return CInt(CUInt(MediaInfo_Open(Me.Handle, FileName)))
     End Function
 
     Public Sub Close()
-        MediaInfo_Close(Me.CMD)
+        MediaInfo_Close(Me.Handle)
     End Sub
 
     Public Function Inform() As String
         ' PtrToStringUni copies the native text into a managed string; a zero pointer gives
         ' Nothing.
-        Return Marshal.PtrToStringUni(MediaInfo_Inform(Me.CMD, CType(0UL, UIntPtr)))
+        Return Marshal.PtrToStringUni(MediaInfo_Inform(Me.Handle, CType(0UL, UIntPtr)))
     End Function
 
     ''' <summary>
@@ -63,29 +63,29 @@ Public NotInheritable Class MediaInfoReader
     ''' call is made.
     ''' </summary>
     Public Function GetItem(ByVal StreamKind As StreamKind, ByVal StreamNumber As Integer, ByVal Parameter As Integer, ByVal KindOfInfo As InfoKind) As String
-        Return Marshal.PtrToStringUni(MediaInfo_GetI(Me.CMD, CType(CUInt(StreamKind), UIntPtr), CType(CULng(StreamNumber), UIntPtr), CType(CULng(Parameter), UIntPtr), CType(CUInt(KindOfInfo), UIntPtr)))
+        Return Marshal.PtrToStringUni(MediaInfo_GetI(Me.Handle, CType(CUInt(StreamKind), UIntPtr), CType(CULng(StreamNumber), UIntPtr), CType(CULng(Parameter), UIntPtr), CType(CUInt(KindOfInfo), UIntPtr)))
     End Function
 
     Public Function GetValue(ByVal StreamKind As StreamKind, ByVal StreamNumber As Integer, ByVal Parameter As String, ByVal KindOfInfo As InfoKind, ByVal KindOfSearch As InfoKind) As String
-        Return Marshal.PtrToStringUni(MediaInfo_Get(Me.CMD, CType(CUInt(StreamKind), UIntPtr), CType(CULng(StreamNumber), UIntPtr), Parameter, CType(CUInt(KindOfInfo), UIntPtr), CType(CUInt(KindOfSearch), UIntPtr)))
+        Return Marshal.PtrToStringUni(MediaInfo_Get(Me.Handle, CType(CUInt(StreamKind), UIntPtr), CType(CULng(StreamNumber), UIntPtr), Parameter, CType(CUInt(KindOfInfo), UIntPtr), CType(CUInt(KindOfSearch), UIntPtr)))
     End Function
 
     Public Function SetOption(ByVal Option_ As String, ByVal Value As String) As String
-        Return Marshal.PtrToStringUni(MediaInfo_Option(Me.CMD, Option_, Value))
+        Return Marshal.PtrToStringUni(MediaInfo_Option(Me.Handle, Option_, Value))
     End Function
 
     Public Function GetState() As Integer
-        Return CInt(CUInt(MediaInfo_State_Get(Me.CMD)))
+        Return CInt(CUInt(MediaInfo_State_Get(Me.Handle)))
     End Function
 
     Public Function GetCount(ByVal StreamKind As StreamKind, ByVal StreamNumber As UInteger) As Integer
         ' UInteger.MaxValue stands for the native -1, which asks MediaInfo for the number of
         ' streams of this kind. Passing it through CLng would send 4294967295, not -1.
         If StreamNumber = UInteger.MaxValue Then
-            Return CInt(CUInt(MediaInfo_Count_Get(Me.CMD, CType(CUInt(StreamKind), UIntPtr), CType(-1L, IntPtr))))
+            Return CInt(CUInt(MediaInfo_Count_Get(Me.Handle, CType(CUInt(StreamKind), UIntPtr), CType(-1L, IntPtr))))
         End If
-        Return CInt(CUInt(MediaInfo_Count_Get(Me.CMD, CType(CUInt(StreamKind), UIntPtr), CType(CLng(StreamNumber), IntPtr))))
+        Return CInt(CUInt(MediaInfo_Count_Get(Me.Handle, CType(CUInt(StreamKind), UIntPtr), CType(CLng(StreamNumber), IntPtr))))
     End Function
 
-    Private CMD As IntPtr
+    Private Handle As IntPtr
 End Class

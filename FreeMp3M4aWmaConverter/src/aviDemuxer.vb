@@ -156,8 +156,7 @@ Public Class aviDemuxer
         ' The first character goes into the lowest byte. The result therefore equals
         ' BitConverter.ToInt32 on the same four ASCII bytes read from a file on a little-endian
         ' machine; "avih" becomes &H68697661.
-        Dim helpToint As Integer = AscW(FourCC.Chars(3)) << 24 Or AscW(FourCC.Chars(2)) << 16 Or AscW(FourCC.Chars(1)) << 8 Or AscW(FourCC.Chars(0))
-        Return helpToint
+        Return AscW(FourCC.Chars(3)) << 24 Or AscW(FourCC.Chars(2)) << 16 Or AscW(FourCC.Chars(1)) << 8 Or AscW(FourCC.Chars(0))
 
     End Function
 
@@ -179,8 +178,8 @@ Public Class aviDemuxer
 
     Public Function isfileAVI(ByVal input As String) As Boolean
         ' Create input file
-        Dim disk As FileStream = Nothing
-        Dim brain As BinaryReader = Nothing
+        Dim fis As FileStream = Nothing
+        Dim dis As BinaryReader = Nothing
 
         CurrentStream = -1
 
@@ -190,29 +189,29 @@ Public Class aviDemuxer
 
         Try
             ' Create input file stream
-            disk = New FileStream(input, FileMode.Open, FileAccess.Read)
-            brain = New BinaryReader(disk)
-            Dim fileSize As Long = disk.Length
+            fis = New FileStream(input, FileMode.Open, FileAccess.Read)
+            dis = New BinaryReader(fis)
+            Dim fileSize As Long = fis.Length
             Dim fileLeft As Long = fileSize
             Dim Block() As Byte
             ReDim Block(4)
 
             ' Read id (eg RIFF)
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim groupId As Integer
             groupId = BitConverter.ToInt32(Block, 0)        ' group id
             fileLeft = fileLeft - 4
 
 
             ' Read size
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim fileGroupSize As Integer
             fileGroupSize = BitConverter.ToInt32(Block, 0)
             fileLeft = fileLeft - 4
 
             ' Read file Type (eg. WAVE or RMID)
 
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim formType As Integer
             formType = BitConverter.ToInt32(Block, 0)
             fileLeft = fileLeft - 4
@@ -223,25 +222,25 @@ Public Class aviDemuxer
                     ' Scanning stops at the first audio stream header. True only means the file
                     ' begins with a RIFF or RIFX AVI header. Callers read HASAudio, and HASVideo
                     ' reflects only stream headers seen before that point.
-                    If Not readElement(fileLeft, disk, brain) Or HASAudio Then Exit While
+                    If Not readElement(fileLeft, fis, dis) Or HASAudio Then Exit While
                 End While
 
                 ' Close the input file
-                brain.Close()
-                disk.Close()
+                dis.Close()
+                fis.Close()
 
 
                 Return True
             Else
 
-                brain.Close()
-                disk.Close()
+                dis.Close()
+                fis.Close()
                 Return False
             End If
         Catch e As Exception
             ' close our resources
-            If brain IsNot Nothing Then brain.Close()
-            If disk IsNot Nothing Then disk.Close()
+            If dis IsNot Nothing Then dis.Close()
+            If fis IsNot Nothing Then fis.Close()
 
             Return False
 
@@ -252,8 +251,8 @@ Public Class aviDemuxer
 
     Public Function convert(ByVal input As String, ByVal output As String) As Boolean
         ' Create input file
-        Dim disk As FileStream = Nothing
-        Dim brain As BinaryReader = Nothing
+        Dim fis As FileStream = Nothing
+        Dim dis As BinaryReader = Nothing
 
 
         mFirstFrame = True
@@ -263,13 +262,13 @@ Public Class aviDemuxer
         scanRawboolean = True
         Try
             ' Create input file stream
-            disk = New FileStream(input, FileMode.Open, FileAccess.Read)
-            brain = New BinaryReader(disk)
+            fis = New FileStream(input, FileMode.Open, FileAccess.Read)
+            dis = New BinaryReader(fis)
             ' FileMode.Create truncates an existing output file before any audio is known to
             ' exist.
             fos = New FileStream(output, FileMode.Create)
             dos = New BinaryWriter(fos)
-            Dim fileSize As Long = disk.Length
+            Dim fileSize As Long = fis.Length
 
             Dim fileLeft As Long = fileSize
 
@@ -277,21 +276,21 @@ Public Class aviDemuxer
             ReDim Block(4)
 
             ' Read id (eg RIFF)
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim groupId As Integer
             groupId = BitConverter.ToInt32(Block, 0)        ' group id
             fileLeft = fileLeft - 4
 
 
             ' Read size
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim fileGroupSize As Integer
             fileGroupSize = BitConverter.ToInt32(Block, 0)
             fileLeft = fileLeft - 4
 
             ' Read file Type (eg. WAVE or RMID)
 
-            Block = brain.ReadBytes(4)
+            Block = dis.ReadBytes(4)
             Dim formType As Integer
             formType = BitConverter.ToInt32(Block, 0)
             fileLeft = fileLeft - 4
@@ -299,13 +298,13 @@ Public Class aviDemuxer
             If ((groupId = ToFourCC(RIFF4CC) Or groupId = ToFourCC(RIFX4CC)) And (formType = ckidAVI)) Then
                 ' While there is something in our "file"
                 While (fileLeft > 0 And Not AppConfig.CancelRequested)
-                    If Not readElement(fileLeft, disk, brain) Then
+                    If Not readElement(fileLeft, fis, dis) Then
 
                         ' Close the input file
                         dos.Close()
                         fos.Close()
-                        brain.Close()
-                        disk.Close()
+                        dis.Close()
+                        fis.Close()
 
                         Return False
 
@@ -317,8 +316,8 @@ Public Class aviDemuxer
                 fos.Close()
 
                 ' Close the input file
-                brain.Close()
-                disk.Close()
+                dis.Close()
+                fis.Close()
 
                 Return False
 
@@ -328,8 +327,8 @@ Public Class aviDemuxer
             ' Close the input file
             dos.Close()
             fos.Close()
-            brain.Close()
-            disk.Close()
+            dis.Close()
+            fis.Close()
 
             Return True
 
@@ -338,8 +337,8 @@ Public Class aviDemuxer
             ' close our resources
             If dos IsNot Nothing Then dos.Close()
             If fos IsNot Nothing Then fos.Close()
-            If brain IsNot Nothing Then brain.Close()
-            If disk IsNot Nothing Then disk.Close()
+            If dis IsNot Nothing Then dis.Close()
+            If fis IsNot Nothing Then fis.Close()
             Return False
 
         End Try

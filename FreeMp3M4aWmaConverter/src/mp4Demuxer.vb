@@ -120,7 +120,7 @@ Public Class mp4Demuxer
                     sdata.Close()
                     inData.Close()
                     retVal = False
-                    GoTo patlayan
+                    GoTo Failed
                 End If
 
                 If atomType = FTYP_ATOM Then
@@ -159,12 +159,12 @@ Public Class mp4Demuxer
             If inData IsNot Nothing Then inData.Close()
 
             retVal = False
-            GoTo patlayan
+            GoTo Failed
         End Try
 
         Return FoundMOOV
 
-patlayan:
+Failed:
         Return retVal
     End Function
 
@@ -253,12 +253,12 @@ patlayan:
 
             retVal = False
 
-            GoTo patlayan
+            GoTo Failed
         End Try
 
         Return False
 
-patlayan:
+Failed:
         Return retVal
     End Function
 
@@ -302,21 +302,21 @@ patlayan:
                 checkAtomSize(atomSize, inData)
 
                 ' For these containers only the header is consumed and reading carries on inside
-                ' them, which is how the walk descends without recursion. GoTo ker acts as
+                ' them, which is how the walk descends without recursion. GoTo NextAtom acts as
                 ' Continue While.
                 If atomType = MDIA_ATOM Then
                     nowReading += ATOM_PREAMBLE_SIZE
-                    GoTo ker
+                    GoTo NextAtom
                 End If
 
                 If atomType = MINF_ATOM Then
                     nowReading += ATOM_PREAMBLE_SIZE
-                    GoTo ker
+                    GoTo NextAtom
                 End If
 
                 If atomType = STBL_ATOM Then
                     nowReading += ATOM_PREAMBLE_SIZE
-                    GoTo ker
+                    GoTo NextAtom
                 End If
                 If atomType = STSC_ATOM Then
                     Dim nowreadingSTSC As Integer = 0
@@ -440,14 +440,14 @@ patlayan:
                     inData.Seek(CLng(atomSize - ATOM_PREAMBLE_SIZE), SeekOrigin.Current)
                     nowReading += atomSize
                 End If
-ker:
+NextAtom:
             End While
             sdata.Close()
             inData.Close()
 
             If foundStsz And foundStbl Then
                 retVal = True
-                GoTo ff
+                GoTo Found
             End If
         Catch exc As Exception
 
@@ -457,14 +457,14 @@ ker:
 
             retVal = False
 
-            GoTo patlayan
+            GoTo Failed
         End Try
 
         ' Reached when stco or stsz is missing, so the function returns False.
         Exit Function
-ff:
+Found:
         Return retVal
-patlayan:
+Failed:
         Return retVal
     End Function
 

@@ -4,10 +4,9 @@ Public Class tagfrm
     ''' </summary>
     Public indexTag As Integer
     ''' <summary>
-    ''' Runs on Load despite its name, so these texts replace the designer texts before first
-    ''' display.
+    ''' These texts replace the designer texts before first display.
     ''' </summary>
-    Private Sub ChangeTagTo_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub tagfrm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Label1.Text = ResourceText.TAGfrm_Label1_Text
         Label2.Text = ResourceText.TAGfrm_Label2_Text
         Label3.Text = ResourceText.TAGfrm_Label3_Text
@@ -60,11 +59,11 @@ Public Class tagfrm
             ' Only entries not yet customised get their title and track number from the file;
             ' customised ones keep their own values.
             If My.Forms.mainfrm.myTags(I).isCustom = False Then
-                Dim mytempx As New MediaInfoReader
-                mytempx.Open(My.Forms.mainfrm.mergeList.Items(I - 1).ToolTipText)
-                My.Forms.mainfrm.myTags(I).myTrackTile = mytempx.GetValue(StreamKind.General, 0, "Title", InfoKind.Text, InfoKind.Name)
-                My.Forms.mainfrm.myTags(I).myTrackPosition = mytempx.GetValue(StreamKind.General, 0, "Track/Position", InfoKind.Text, InfoKind.Name)
-                mytempx.Close()
+                Dim reader As New MediaInfoReader
+                reader.Open(My.Forms.mainfrm.mergeList.Items(I - 1).ToolTipText)
+                My.Forms.mainfrm.myTags(I).myTrackTile = reader.GetValue(StreamKind.General, 0, "Title", InfoKind.Text, InfoKind.Name)
+                My.Forms.mainfrm.myTags(I).myTrackPosition = reader.GetValue(StreamKind.General, 0, "Track/Position", InfoKind.Text, InfoKind.Name)
+                reader.Close()
             End If
             ' Once marked custom, a later OK to All will not read this file's title and track
             ' number again.
