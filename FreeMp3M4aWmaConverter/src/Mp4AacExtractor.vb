@@ -126,11 +126,11 @@ Public NotInheritable Class Mp4AacExtractor
                 ' Sizes below 8 stop the walk, which covers 0 (atom runs to end of file), 1
                 ' (64-bit size follows) and values above Int32.MaxValue that read as negative.
                 ' Otherwise a 24-byte atom at 0 moves position from 8 to 24.
-                If atomSize - 8 < 0 Then
+                If atomSize - AtomHeaderSize < 0 Then
                     Exit While
                 End If
-                position += atomSize - 8
-                stream.Seek(atomSize - 8, SeekOrigin.Current)
+                position += atomSize - AtomHeaderSize
+                stream.Seek(atomSize - AtomHeaderSize, SeekOrigin.Current)
             End While
             reader.Close()
             stream.Close()

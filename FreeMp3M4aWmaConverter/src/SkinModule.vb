@@ -17,7 +17,7 @@ Module SkinModule
     Function ParentDirectory(ByVal path As String) As String
         Dim result As String
         Dim index As Integer
-        Dim folder As String = New String(CType(String.Empty, Char()))
+        Dim folder As String = String.Empty
         For index = path.Length To 1 Step -1
             If Mid(path, index, 1) = LookupStrings.LookupString(-279414951) Then
                 folder = Mid(path, 1, index)
@@ -34,7 +34,7 @@ Module SkinModule
     Function FileNameOf(ByVal path As String) As String
         Dim result As String
         Dim index As Integer
-        Dim fileName As String = New String(CType(String.Empty, Char()))
+        Dim fileName As String = String.Empty
         For index = path.Length To 1 Step -1
             If Mid(path, index, 1) = LookupStrings.LookupString(-279414951) Then
                 fileName = Mid(path, index + 1, path.Length - index)

@@ -364,7 +364,7 @@ Public Class aviDemuxer
 
         ' Fewer than 8 bytes cannot hold an id and a size. The remainder is skipped, and False
         ' stops the caller's loop.
-        If left < 8 Then
+        If left < TWODWORDSSIZE Then
             ' this is the end of the VALID data
 
             skipData(left, fis)
@@ -427,7 +427,7 @@ Public Class aviDemuxer
 
     Private Function readElement(ByRef left As Long, ByVal fis As FileStream, ByVal dis As BinaryReader) As Boolean
 
-        If left < 8 Then
+        If left < TWODWORDSSIZE Then
             ' this is the end of the VALID data
             skipData(left, fis)
 
@@ -623,7 +623,7 @@ Public Class aviDemuxer
             _channelConfig = stSFStruct.wChannels01
         ElseIf MYSTREAMS(CurrentStream).fccHandler = 8192 Then
             mOutFormat = "AC3"
-        ElseIf MYSTREAMS(CurrentStream).fccHandler = 85 Or MYSTREAMS(CurrentStream).fccHandler = 80 Then
+        ElseIf MYSTREAMS(CurrentStream).fccHandler = ckidMP3 Or MYSTREAMS(CurrentStream).fccHandler = 80 Then
             mOutFormat = "MP3"
 
         ElseIf MYSTREAMS(CurrentStream).fccHandler = 1 Then

@@ -142,12 +142,12 @@ Public Class mp4Demuxer
 
                 ' Sizes below 8 stop the walk: 0 (atom runs to end of file), 1 (64-bit size
                 ' follows) and values above Int32.MaxValue that read as negative.
-                If atomSize - 8 < 0 Then
+                If atomSize - ATOM_PREAMBLE_SIZE < 0 Then
                     Exit While
                 End If
                 ' The size includes the 8 bytes already read, so only the body is skipped.
-                currentPos += (atomSize - 8)
-                inData.Seek(CLng(atomSize - 8), SeekOrigin.Current)
+                currentPos += (atomSize - ATOM_PREAMBLE_SIZE)
+                inData.Seek(CLng(atomSize - ATOM_PREAMBLE_SIZE), SeekOrigin.Current)
             End While
 
             sdata.Close()

@@ -22,7 +22,7 @@ namespace MKVDemuxerLib
             m_ConnectionPointContainer.FindConnectionPoint(
                 ref eventsGuid,
                 out pConnectionPoint);
-            m_ConnectionPoint = (IConnectionPoint)pConnectionPoint;
+            m_ConnectionPoint = pConnectionPoint;
             m_aEventSinkHelpers = new ArrayList();
         }
 
