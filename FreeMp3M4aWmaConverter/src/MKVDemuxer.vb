@@ -164,14 +164,10 @@ Public Class MKVDemuxer
         Dim myFile1 As FileStream = Nothing, myFile2 As FileStream = Nothing
         Dim myBinaryReader As BinaryReader
         Dim myBinaryWriter As BinaryWriter
-        Dim data() As Byte
 
 
         myFile1 = New FileStream(input, FileMode.Open, FileAccess.Read)
         myBinaryReader = New BinaryReader(myFile1)
-        ReDim data(3)
-        myFile2 = Nothing
-        myBinaryWriter = Nothing
 
         myFile2 = New FileStream(output, FileMode.Create)
         myBinaryWriter = New BinaryWriter(myFile2)
@@ -188,7 +184,6 @@ Public Class MKVDemuxer
                 If AppConfig.CancelRequested Then Exit For
                 RaiseEvent working(SkinModule.Percent(j, sampleCount - 1))
                 myMKV.getSampleInfo(j, sampleTime, sampleDuration, len, samplePosition)
-                ReDim cluster(CInt(len))
 
 
                 ' getSampleInfo gives the sample's absolute file offset.
@@ -275,8 +270,7 @@ Public Class MKVDemuxer
         'raw_data_block info
 
         Try
-            Dim buff(7) As Byte
-            buff = BitConverter.GetBytes(header)
+            Dim buff() As Byte = BitConverter.GetBytes(header)
             If BitConverter.IsLittleEndian Then
                 Array.Reverse(buff)
             End If

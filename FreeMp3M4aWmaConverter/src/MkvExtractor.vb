@@ -58,7 +58,6 @@ Public NotInheritable Class MkvExtractor
     End Function
 
     Public Function ExtractToFile(ByVal sourceFile As String, ByVal outputFile As String) As Boolean
-        Dim buffer As Byte()
         Dim reader As BinaryReader
         Dim writer As BinaryWriter
         Dim duration, sampleCount As Long
@@ -138,12 +137,8 @@ Public NotInheritable Class MkvExtractor
         myMKV.getDuration(duration)
         myMKV.getSampleCount(sampleCount)
 
-        inStream = Nothing
         inStream = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
         reader = New BinaryReader(inStream)
-        buffer = New Byte(3) {}
-        outStream = Nothing
-        writer = Nothing
         outStream = New FileStream(outputFile, FileMode.Create)
         writer = New BinaryWriter(outStream)
         _isExtracting = True
@@ -161,7 +156,6 @@ Public NotInheritable Class MkvExtractor
                 End If
                 RaiseEvent Progress(CInt(SkinModule.Percent(index, sampleCount - 1)))
                 myMKV.getSampleInfo(index, sampleTime, sampleDuration, sampleSize, samplePosition)
-                sampleData = New Byte(CInt(sampleSize)) {}
                 ' Each sample is read at its absolute position from the demuxer's index rather than
                 ' sequentially.
                 inStream.Seek(samplePosition, SeekOrigin.Begin)
@@ -240,8 +234,7 @@ Public NotInheritable Class MkvExtractor
         Try
             ' The 56 header bits sit in the low 7 bytes of the Long. After reversal to big-endian,
             ' byte 0 is the unused top byte and is skipped.
-            Dim headerBytes As Byte() = New Byte(7) {}
-            headerBytes = BitConverter.GetBytes(header)
+            Dim headerBytes As Byte() = BitConverter.GetBytes(header)
             If BitConverter.IsLittleEndian Then
                 Array.Reverse(headerBytes)
             End If

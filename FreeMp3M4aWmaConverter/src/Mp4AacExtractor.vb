@@ -76,16 +76,13 @@ Public NotInheritable Class Mp4AacExtractor
     ''' or moov was seen. It records where the moov atom lies for FindSoundTrack.
     ''' </summary>
     Public Function IsMp4File(ByVal fileName As String) As Boolean
-        Dim bufferSize As Integer
         Dim buffer As Byte()
         Dim reader As BinaryReader
         Dim stream As FileStream = Nothing
         reader = Nothing
-        bufferSize = 4096
         Dim found As Boolean
         Dim position As Integer = 0
         found = False
-        buffer = New Byte(3) {}
         Try
             stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
@@ -147,14 +144,11 @@ Public NotInheritable Class Mp4AacExtractor
     ''' index and channels of its mp4a entry. Needs MoovOffset and MoovSize from IsMp4File.
     ''' </summary>
     Public Shared Function FindSoundTrack(ByVal fileName As String) As Boolean
-        Dim bufferSize As Integer
         Dim buffer As Byte()
         Dim reader As BinaryReader
         Dim stream As FileStream = Nothing
         reader = Nothing
-        bufferSize = 4096
         Dim bytesRead As Integer = 0
-        buffer = New Byte(3) {}
         Try
             stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(stream)
@@ -186,8 +180,7 @@ Public NotInheritable Class Mp4AacExtractor
                     ' Reads the whole trak body. The first trak whose hdlr box names the handler
                     ' type soun, after its version/flags and pre_defined words, is taken. Its mp4a
                     ' entry holds the rate's integer part at 28; the channels come from esds.
-                    Dim trackData As Byte() = New Byte(atomSize - AtomHeaderSize - 1) {}
-                    trackData = reader.ReadBytes(atomSize - AtomHeaderSize)
+                    Dim trackData As Byte() = reader.ReadBytes(atomSize - AtomHeaderSize)
                     Dim text As String = System.Text.Encoding.ASCII.GetString(trackData)
                     Dim handler As Integer = text.IndexOf("hdlr")
                     If handler >= 0 AndAlso Mid(text, handler + 13, 4) = "soun" Then
@@ -221,14 +214,11 @@ Public NotInheritable Class Mp4AacExtractor
     ''' only if both stco and stsz were found, and stsc is optional.
     ''' </summary>
     Public Shared Function ReadTrackTables(ByVal fileName As String) As Boolean
-        Dim bufferSize As Integer
         Dim buffer As Byte()
         Dim reader As BinaryReader
         Dim stream As FileStream = Nothing
         reader = Nothing
-        bufferSize = 4096
         Dim position As Integer = 0
-        buffer = New Byte(3) {}
         Dim hasChunkOffsets As Boolean = False
         Dim hasSampleSizes As Boolean = False
         Dim atomType, atomSize, versionFlags, entryCount, stscRead, entryIndex, chunkIndex, stcoRead, sampleIndex As Integer
@@ -385,8 +375,6 @@ Public NotInheritable Class Mp4AacExtractor
     ''' only after all three parse steps succeed.
     ''' </summary>
     Public Function ExtractAacFile(ByVal sourceFile As String, ByVal outputFile As String) As Integer
-        Dim bufferSize As Integer
-        Dim buffer As Byte()
         Dim result As Integer
         Dim reader As BinaryReader
         Dim writer As BinaryWriter
@@ -395,8 +383,6 @@ Public NotInheritable Class Mp4AacExtractor
         writer = Nothing
         inStream = Nothing
         reader = Nothing
-        bufferSize = 4096
-        buffer = New Byte(3) {}
         ' AndAlso keeps the order, since each step reads offsets the previous one stored.
         If Me.IsMp4File(sourceFile) AndAlso FindSoundTrack(sourceFile) AndAlso ReadTrackTables(sourceFile) Then
             Dim currentChunkSamples, chunkPosition, sampleIndex, samplesInChunk, chunkIndex, entryIndex, sampleInChunk As Integer
@@ -523,8 +509,7 @@ Public NotInheritable Class Mp4AacExtractor
         header = PackBits(header, 11, 2047)
         header = PackBits(header, 2, 0)
         Try
-            Dim headerBytes As Byte() = New Byte(7) {}
-            headerBytes = BitConverter.GetBytes(header)
+            Dim headerBytes As Byte() = BitConverter.GetBytes(header)
             If BitConverter.IsLittleEndian Then
                 Array.Reverse(headerBytes)
             End If

@@ -194,7 +194,6 @@ Public Class aviDemuxer
             Dim fileSize As Long = fis.Length
             Dim fileLeft As Long = fileSize
             Dim Block() As Byte
-            ReDim Block(4)
 
             ' Read id (eg RIFF)
             Block = dis.ReadBytes(4)
@@ -273,7 +272,6 @@ Public Class aviDemuxer
             Dim fileLeft As Long = fileSize
 
             Dim Block() As Byte
-            ReDim Block(4)
 
             ' Read id (eg RIFF)
             Block = dis.ReadBytes(4)
@@ -376,7 +374,6 @@ Public Class aviDemuxer
         If AppConfig.CancelRequested Then Return Nothing
 
         Dim Block() As Byte
-        ReDim Block(4)
 
         ' Read element id
         Block = dis.ReadBytes(4)
@@ -439,7 +436,6 @@ Public Class aviDemuxer
         If AppConfig.CancelRequested Then Return Nothing
 
         Dim Block() As Byte
-        ReDim Block(4)
 
         ' Read element id
 
@@ -870,16 +866,15 @@ Public Class aviDemuxer
         Try
 
 
-            Dim gettingtotal As Byte() = New Byte(7) {}
-            gettingtotal = BitConverter.GetBytes(helper)
+            Dim headerBytes As Byte() = BitConverter.GetBytes(helper)
             ' GetBytes yields little-endian order here, and reversing makes it big-endian. Byte 0
             ' is then the always-zero top byte, and bytes 1 to 7 are the header in stream order.
             If (BitConverter.IsLittleEndian) Then
-                Array.Reverse(gettingtotal)
+                Array.Reverse(headerBytes)
             End If
 
 
-            inDos.Write(gettingtotal, 1, 7)
+            inDos.Write(headerBytes, 1, 7)
             inDos.Write(chunk, 0, totalframesize)
 
         Catch e As IOException

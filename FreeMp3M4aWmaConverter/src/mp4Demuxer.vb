@@ -85,7 +85,6 @@ Public Class mp4Demuxer
     Public Function isfileMP4(ByVal input As String) As Boolean
         Dim inData As FileStream = Nothing
         Dim sdata As BinaryReader = Nothing
-        Dim bufsize As Integer = 4096
         Dim retVal As Boolean
         Dim currentPos As Integer = 0
         Dim FoundMOOV As Boolean = False
@@ -176,7 +175,6 @@ Failed:
     Public Shared Function getAudioTrakInfo(ByVal input As String) As Boolean
         Dim inData As FileStream = Nothing
         Dim sdata As BinaryReader = Nothing
-        Dim bufsize As Integer = 4096
         Dim retVal As Boolean
         Dim currentPos As Integer = 0
         Dim data(3) As Byte
@@ -212,9 +210,7 @@ Failed:
                 checkAtomSize(atomSize, inData)
 
                 If (atomType = TRAK_ATOM) Then
-                    Dim buffer(atomSize - ATOM_PREAMBLE_SIZE - 1) As Byte
-
-                    buffer = sdata.ReadBytes(atomSize - ATOM_PREAMBLE_SIZE)
+                    Dim buffer() As Byte = sdata.ReadBytes(atomSize - ATOM_PREAMBLE_SIZE)
 
 
                     ' The handler type follows hdlr's version/flags and pre_defined words.
@@ -269,7 +265,6 @@ Failed:
     Public Shared Function fillAudioTrakInfo(ByVal input As String) As Boolean
         Dim inData As FileStream = Nothing
         Dim sdata As BinaryReader = Nothing
-        Dim bufsize As Integer = 4096
         Dim retVal As Boolean
         Dim nowReading As Integer = 0
         Dim data(3) As Byte
@@ -470,8 +465,6 @@ Failed:
 
 
     Public Function convertnow(ByVal input As String, ByVal output As String) As Integer
-        Dim bufsize As Integer = 4096
-        Dim data(3) As Byte
         If isfileMP4(input) Then
             If mp4Demuxer.getAudioTrakInfo(input) Then
                 If mp4Demuxer.fillAudioTrakInfo(input) Then
@@ -516,9 +509,7 @@ Failed:
                             ' Samples within a chunk lie back to back, so they are read in
                             ' sequence without seeking.
                             For j As Integer = 0 To sampleToCome - 1
-                                Dim aac() As Byte
-                                ReDim aac(listSampleSize(nowSample) - 1)
-                                aac = sdata.ReadBytes(listSampleSize(nowSample))
+                                Dim aac() As Byte = sdata.ReadBytes(listSampleSize(nowSample))
                                 writeAACHeader(aac, outData)
                                 nowAddress += listSampleSize(nowSample)
                                 nowSample += 1
@@ -641,8 +632,7 @@ Failed:
         'raw_data_block info
 
         Try
-            Dim buff(7) As Byte
-            buff = BitConverter.GetBytes(header)
+            Dim buff() As Byte = BitConverter.GetBytes(header)
             If BitConverter.IsLittleEndian Then
                 Array.Reverse(buff)
             End If
